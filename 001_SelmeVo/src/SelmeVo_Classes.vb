@@ -16,7 +16,7 @@ Friend Class clsEncryptor
 #End Region
 
 #Region "public Properties"
-    Friend WriteOnly Property Set_My_Parent() As frmDataexport Implements IMN_Class.Set_My_Parent
+    Friend WriteOnly Property Set_My_Parent() As frmDataexport
         Set(ByVal value As frmDataexport)
             MyParent = value
             Set_K2()
@@ -24,7 +24,7 @@ Friend Class clsEncryptor
         End Set
     End Property
 
-    Friend Property Is_Disposed() As Boolean Implements IMN_ALL.Is_Disposed
+    Friend Property Is_Disposed() As Boolean
 
     Friend ReadOnly Property New_GUID() As String
         Get
@@ -252,13 +252,13 @@ Friend Class clsDruckdokument
 
 #Region "Friend Properties"
 
-    Friend WriteOnly Property Set_My_Parent() As frmDataexport Implements IMN_Class.Set_My_Parent
+    Friend WriteOnly Property Set_My_Parent() As frmDataexport
         Set(ByVal value As frmDataexport)
             MyParent = value
         End Set
     End Property
 
-    Friend Property Is_Disposed() As Boolean Implements IMN_ALL.Is_Disposed
+    Friend Property Is_Disposed() As Boolean
 
     Friend Property Page() As Int32
 

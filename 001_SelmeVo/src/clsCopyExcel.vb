@@ -64,7 +64,7 @@ Friend Class clsCopyExcel
 
 #Region "IMN_ALL Routines"
 
-  Friend Property Is_Disposed As Boolean = False Implements IMN_ALL.Is_Disposed
+  Friend Property Is_Disposed As Boolean = False
 
 #End Region
 

@@ -60,7 +60,7 @@ Friend Class clsCopyOpenOffice
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Friend Property Is_Disposed() As Boolean Implements IMN_ALL.Is_Disposed
+    Friend Property Is_Disposed() As Boolean
 
     Friend WriteOnly Property Save_To_File As String
         Set(ByVal value As String)

@@ -51,7 +51,7 @@ Friend Class clsCopySemikolon
     End Property
 
 #Region "Interface member Properties"
-    Friend Property Is_Disposed As Boolean Implements IMN_ALL.Is_Disposed
+    Friend Property Is_Disposed As Boolean
 #End Region 'Interface member Properties
 
 #End Region 'Properties

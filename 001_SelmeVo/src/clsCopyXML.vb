@@ -28,7 +28,7 @@ Friend Class clsCopyXML
         End Set
     End Property
 #Region "Interface member Properties"
-    Friend Property Is_Disposed As Boolean Implements IMN_ALL.Is_Disposed
+    Friend Property Is_Disposed As Boolean
 #End Region 'Interface member Properties
 
     ''' <summary>

@@ -49,7 +49,7 @@ Friend Class clsDB
 
     Private CI As CultureInfo = CultureInfo.InvariantCulture
 
-    Friend Property Is_Disposed() As Boolean Implements IMN_Class.Is_Disposed
+    Friend Property Is_Disposed() As Boolean
 
 
     Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)

@@ -7,7 +7,7 @@
 ''' <remarks></remarks>
 Friend Class clsPF3Method
     Implements IMN_DataClass
-    Friend Property Is_Disposed As Boolean Implements IMN_DataClass.Is_Disposed
+    Friend Property Is_Disposed As Boolean
     Friend Property ChangeInDevice As Pf3Objects.eTestChangeTypes
     Friend Property TestName As SerializableDictionary(Of Integer, String)
     Friend Property ID As Integer
@@ -176,7 +176,7 @@ End Class
 Friend Class clsOfficeAppliactions
     Implements IMN_DataClass
 
-    Friend Property Is_Disposed As Boolean Implements IMN_DataClass.Is_Disposed
+    Friend Property Is_Disposed As Boolean
     Friend Property SaveOriginalOOFormat As Boolean
     Friend Property SaveOriginalExcelFormat As Boolean
     Friend Property StartOOApplication As Boolean

@@ -37,7 +37,7 @@ Friend Class clsFP100
 #Region " IMN_Class "
 
     ' ReSharper disable once InconsistentNaming
-    Private WriteOnly Property Set_My_Parent As frmDataexport Implements IMN_Class.Set_My_Parent
+    Private WriteOnly Property Set_My_Parent As frmDataexport
         Set
             MyParent = Value
             ' The search runs here and not in New, because it needs MyParent for the port list and
@@ -141,7 +141,7 @@ Friend Class clsFP100
         End Set
     End Property
 
-    Friend Property Is_Disposed() As Boolean Implements IMN_Class.Is_Disposed
+    Friend Property Is_Disposed() As Boolean
 
     Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)
         If Not Is_Disposed Then

@@ -36,7 +36,7 @@ Friend Class clsMessageWriter
 
 #Region "Properties"
 
-    Friend Property Is_Disposed As Boolean Implements IMN_Class.Is_Disposed
+    Friend Property Is_Disposed As Boolean
 
     Friend Property Last_Path As String = String.Empty
     Friend Property Last_File As String = String.Empty

@@ -28,7 +28,7 @@ Friend Class clsOriginal
     End Property
 
 
-    Friend Property Is_Disposed As Boolean Implements IMN_Class.Is_Disposed
+    Friend Property Is_Disposed As Boolean
 
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If (Not Is_Disposed) Then

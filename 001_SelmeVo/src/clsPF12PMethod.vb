@@ -10,7 +10,7 @@ Friend Class clsPF12PMethod
 #Region "Properties"
 
 #Region "Interface member Properties"
-    Friend Property Is_Disposed As Boolean Implements IMN_ALL.Is_Disposed
+    Friend Property Is_Disposed As Boolean
 #End Region 'Interface member Properties
 #Region "Internal properties"
     ' unique id of measurement

@@ -27,7 +27,7 @@ Friend Class clsRegistry
 
 #Region "Private Properties, welche die Schnittstelle zwingend vorgibt"
 
-    Friend Property Is_Disposed As Boolean Implements IMN_ALL.Is_Disposed
+    Friend Property Is_Disposed As Boolean
 
     Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)
         If (Not CBool(Is_Disposed)) Then

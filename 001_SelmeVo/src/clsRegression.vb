@@ -80,7 +80,7 @@ Friend Class clsRegression
 
 #Region "Properties"
     ' Write-Only Properties
-    Friend WriteOnly Property Set_My_Parent() As frmDataexport Implements IMN_Class.Set_My_Parent
+    Friend WriteOnly Property Set_My_Parent() As frmDataexport
         Set(value As frmDataexport)
             MyParent = value
         End Set

@@ -43,7 +43,7 @@ Class clsRemoteControl
             MyParentForm = value
         End Set
     End Property
-    Friend Property Is_Disposed() As Boolean Implements IMN_Class.Is_Disposed
+    Friend Property Is_Disposed() As Boolean
     Friend Property Status() As Boolean = True
     Friend WriteOnly Property Set_Exclusions() As String()
         Set(ByVal value As String())

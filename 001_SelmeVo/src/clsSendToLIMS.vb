@@ -70,7 +70,7 @@ Partial Friend Class clsSendToLIMS : Implements IMN_Class
 
 #Region "IMN_Class :"
 
-    Friend Property Is_Disposed() As Boolean = False Implements IMN_Class.Is_Disposed
+    Friend Property Is_Disposed() As Boolean = False
 
 
     Protected Overridable Sub Dispose(disposing As Boolean)

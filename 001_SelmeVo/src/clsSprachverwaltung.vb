@@ -59,7 +59,7 @@ Friend Class clsSprachverwaltung
         End Set
     End Property
 
-    Friend Property Is_Disposed As Boolean = False Implements IMN_ALL.Is_Disposed
+    Friend Property Is_Disposed As Boolean = False
 
     Protected Overridable Overloads Sub Dispose(disposing As Boolean)
         If Not Is_Disposed Then
@@ -70,7 +70,7 @@ Friend Class clsSprachverwaltung
         End If
     End Sub
 
-    Friend Overloads Sub Dispose() Implements IMN_ALL.Dispose, IDisposable.Dispose
+    Friend Overloads Sub Dispose() Implements IDisposable.Dispose
         Dispose(True)
         GC.SuppressFinalize(Me)
     End Sub

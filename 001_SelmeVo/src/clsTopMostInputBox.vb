@@ -12,7 +12,7 @@ Friend Class clsTopMostInputBox
         End Set
     End Property
 
-    Public Property Is_Disposed As Boolean = False Implements IMN_Class.Is_Disposed
+    Public Property Is_Disposed As Boolean = False
 
     Protected Overridable Overloads Sub Dispose(disposing As Boolean)
         Try
@@ -26,7 +26,7 @@ Friend Class clsTopMostInputBox
         End Try
     End Sub
 
-    Friend Overloads Sub Dispose() Implements IMN_Class.Dispose, IDisposable.Dispose
+    Friend Overloads Sub Dispose() Implements IDisposable.Dispose
         Try
             Dispose(True)
             GC.SuppressFinalize(Me)

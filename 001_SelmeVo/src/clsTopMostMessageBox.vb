@@ -14,7 +14,7 @@ Friend Class clsTopMostMessageBox
         End Set
     End Property
 
-    Friend Property Is_Disposed As Boolean = False Implements IMN_ALL.Is_Disposed
+    Friend Property Is_Disposed As Boolean = False
 
     Protected Overridable Overloads Sub Dispose(disposing As Boolean)
         If Not Is_Disposed Then
@@ -25,7 +25,7 @@ Friend Class clsTopMostMessageBox
         End If
     End Sub
 
-    Friend Overloads Sub Dispose() Implements IMN_ALL.Dispose, IDisposable.Dispose
+    Friend Overloads Sub Dispose() Implements IDisposable.Dispose
         Dispose(True)
         GC.SuppressFinalize(Me)
     End Sub

@@ -15,7 +15,7 @@ Friend Class clsUnits
         End Set
     End Property
 
-    Friend Property Is_Disposed As Boolean = False Implements IMN_Class.Is_Disposed
+    Friend Property Is_Disposed As Boolean = False
 
     Protected Overridable Overloads Sub Dispose(disposing As Boolean)
         Try
@@ -29,7 +29,7 @@ Friend Class clsUnits
         End Try
     End Sub
 
-    Friend Overloads Sub Dispose() Implements IMN_Class.Dispose, IDisposable.Dispose
+    Friend Overloads Sub Dispose() Implements IDisposable.Dispose
         Try
             Dispose(True)
             GC.SuppressFinalize(Me)

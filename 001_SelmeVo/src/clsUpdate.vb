@@ -87,7 +87,7 @@ Friend Class clsUpdate
     Private ULog As New System.Text.StringBuilder(2000) 'Protokoll für den remoteControl Support
 
     Private CI As CultureInfo = CultureInfo.InvariantCulture
-    Private _shell As SelmeVo.Shell32.IShellDispatch
+    Private _shell As Shell32ZipOnly.IShellDispatch
 
     Private Info_File As String = String.Empty
     Private wRequest As WebRequest = Nothing
@@ -261,11 +261,11 @@ Friend Class clsUpdate
             Me.ULog.Append(vbCrLf)
             Me.ULog.Append(" - start Sub ShellCopy" & vbCrLf)
             If _shell Is Nothing Then
-                _shell = DirectCast(CreateObject("Shell.Application"), SelmeVo.Shell32.IShellDispatch)
+                _shell = DirectCast(CreateObject("Shell.Application"), Shell32ZipOnly.IShellDispatch)
             End If
-            Dim dir As SelmeVo.Shell32.IFolder = _shell.Namespace(destination)
-            Dim item As SelmeVo.Shell32.IFolder = _shell.Namespace(source)
-            Dim itemList As SelmeVo.Shell32.IFolderItems = item.Items()
+            Dim dir As Shell32ZipOnly.IShellFolder = _shell.Namespace(destination)
+            Dim item As Shell32ZipOnly.IShellFolder = _shell.Namespace(source)
+            Dim itemList As Object = item.Items()
 
             Me.ULog.Append(" - try to copy " & source & " to " & destination & vbCrLf)
             dir.CopyHere(itemList, Nothing)

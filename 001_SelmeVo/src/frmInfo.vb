@@ -9,7 +9,7 @@ Friend Class frmInfo
     ''' </summary>
     Private MyParent As frmDataexport = Nothing
 
-    Friend WriteOnly Property Set_My_Parent() As frmDataexport Implements IMN_Form.Set_My_Parent
+    Friend WriteOnly Property Set_My_Parent() As frmDataexport
         Set(ByVal value As frmDataexport)
             MyParent = value
         End Set

@@ -84,4 +84,11 @@ Partial Friend Class frmStatistik
         End If
     End Sub
 
+    Private Sub WriteError(ByVal Caller As String, ByRef e As Exception) Implements IMN_ALL.WriteError
+        Try
+            MyParent.WriteErrorM(My.Resources.Form & Me.GetType.Name & My.Resources.Komma & Caller & vbNewLine & e.ToString, e)
+        Catch ex As Exception
+        End Try
+    End Sub
+
 End Class
