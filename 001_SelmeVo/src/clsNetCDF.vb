@@ -316,13 +316,13 @@ Friend Class clsNetCDF
 
     Private Function CDF_Get_Version() As String
         Try
-            Dim ptr As Integer = -1
+            Dim ptr As IntPtr
             Dim Tst_Text As String = String.Empty
 
             ' The returned pointer refers to a string owned by the library. PtrToStringAnsi copies
             ' it into a managed string, and the pointer is not freed here.
             ptr = NativeMethods.nc_Inq_LibVers()
-            Dim tmpPtr As New IntPtr(ptr)
+            Dim tmpPtr As IntPtr = ptr
             Tst_Text = Marshal.PtrToStringAnsi(tmpPtr)
             Return Tst_Text
         Catch ex As Exception
@@ -335,11 +335,11 @@ Friend Class clsNetCDF
 
     Friend Function CDF_Get_Error_Text(ErrNo As Integer) As String
         Try
-            Dim ptr As Integer = -1
+            Dim ptr As IntPtr
             Dim Tst_Text As String = String.Empty
 
             ptr = NativeMethods.nc_StrError(ErrNo)
-            Dim tmpPtr As New IntPtr(ptr)
+            Dim tmpPtr As IntPtr = ptr
             Tst_Text = Marshal.PtrToStringAnsi(tmpPtr)
             Return Tst_Text
         Catch ex As Exception

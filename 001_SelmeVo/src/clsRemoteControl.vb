@@ -1645,4 +1645,20 @@ Class clsRemoteControl
         Return False
     End Function
 
+    ''' <summary>
+    ''' Wavelength in nm: for the PF3 that of LED 1 to 3 of the block found, for the PF12+ that of its
+    ''' special filter. Without such data the number passed in is returned.
+    ''' </summary>
+    Friend Function Get_Wavelength(Index As Integer, IsPF3 As Boolean) As Integer
+        If IsPF3 AndAlso MyPF3 IsNot Nothing Then
+            Select Case Index
+                Case 1 : Return MyPF3.WL1
+                Case 2 : Return MyPF3.WL2
+                Case 3 : Return MyPF3.WL3
+            End Select
+        End If
+        If Not IsPF3 AndAlso MyPF12P IsNot Nothing AndAlso MyPF12P.HasSpecialFilter Then Return MyPF12P.SpecialFilterWL
+        Return Index
+    End Function
+
 End Class

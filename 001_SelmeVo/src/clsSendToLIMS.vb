@@ -578,7 +578,7 @@ Partial Friend Class clsSendToLIMS : Implements IMN_Class
         '   send data via TCP connection
         Try
             '   reset received data
-            Last_Received = String.Empty
+            LastReceived = String.Empty
             '   time out counter reset
             Ende = False
 
@@ -610,7 +610,7 @@ Partial Friend Class clsSendToLIMS : Implements IMN_Class
 
                 If Bytes > 0 Then
                     Inhalt = Encoding.ASCII.GetString(ReceiveBuffer, 0, Bytes)
-                    If Inhalt <> String.Empty Then Last_Received = Inhalt
+                    If Inhalt <> String.Empty Then LastReceived = Inhalt
                 End If
 
             Loop While Not Ende

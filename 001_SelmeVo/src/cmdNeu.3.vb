@@ -24,7 +24,7 @@ Partial Friend Class cmdNeu
             MyParentForm = Value
         End Set
     End Property
-    Private Sub _CleanUp() Implements IMN_ALL.CleanUp
+    Private Sub CleanUp() Implements IMN_ALL.CleanUp
         If Me.IsDisposed Then Exit Sub
         TTest = Nothing
         LumiRows = Nothing
@@ -126,7 +126,7 @@ Partial Friend Class cmdNeu
         MyParent = Nothing
     End Sub
 
-    Private Sub _WriteError(ByVal Caller As String, ByRef e As Exception) Implements IMN_ALL.WriteError
+    Private Sub WriteError(ByVal Caller As String, ByRef e As Exception) Implements IMN_ALL.WriteError
 #Disable Warning CA1031 ' Do not catch general exception types
         ' Any failure while reporting is swallowed so that WriteError never throws back into the
         ' catch block that called it.

@@ -415,7 +415,7 @@ Partial Friend Class cmdNeu
             If Result = DialogResult.OK Then
                 Dim sText As String = Me.ConvertTableToString
                 MyParent._OriginalWriter.Original_Type = frmDataexport.enumOriginalType.Lumi
-                MyParent._OriginalWriter(Me.FileName) = sText
+                MyParent._OriginalWriter.SetOriginalString(Me.FileName) = sText
                 ' Printing is enabled once a measurement has been saved.
                 Me.cmdPrint.Enabled = True
             End If

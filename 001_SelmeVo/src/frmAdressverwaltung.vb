@@ -395,7 +395,7 @@ Friend Class frmAdressverwaltung
         Try
             Dim path As String = MyParent.Address_Path
             If IO.File.Exists(path) Then IO.File.Delete(path)
-            MyParent.DS_Save_XML(path, ds)
+            MyParent._Writer.DS_Save_XML(path, ds, Nothing)
         Catch ex As Exception
             Call WriteError("Sub SaveDataTable", ex)
         End Try

@@ -145,6 +145,8 @@ Partial Friend Class frmDataexport
 		' From here on they name files inside those folders, so the order of these two steps must
 		' not change.
 		LanguagePfad &= "\mn_dataexport_language.xml"
+		' The language file ships in the program folder and is put into the data folder when missing there.
+		If Not File.Exists(LanguagePfad) AndAlso File.Exists(Application.StartupPath & "\language\mn_dataexport_language.xml") Then File.Copy(Application.StartupPath & "\language\mn_dataexport_language.xml", LanguagePfad)
 		IniPfad &= "\ini.xml"
 		InternetPfad &= "\_Internet.ini"
 		GUIDPfad &= "\guids.xml"

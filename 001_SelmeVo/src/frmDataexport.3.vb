@@ -650,7 +650,7 @@ Partial Friend Class frmDataexport
         End Try
     End Sub
 
-    Private Sub Timer3_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Timer3_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer3.Tick
         Try
             LOGFenster.SetProgressbar()
 

@@ -27,7 +27,7 @@ Partial Friend Class frmDataexport
                 bmp = CType(StatistikFenster.Picture1.Image, Bitmap)
             End If
         End If
-        If CheckOpenWindow("frmLumi") > -99 AndAlso bmp Is Nothing Then
+        If CheckOpenWindow(NameOf(cmdNeu)) > -99 AndAlso bmp Is Nothing Then
             If LumiFenster.Picture1.Image IsNot Nothing Then
                 bmp = CType(LumiFenster.Picture1.Image, Bitmap)
             End If

@@ -138,7 +138,7 @@ Partial Friend Class frmDataexport
     ''' This field is declared WithEvents outside the designer region, so Handles clauses naming
     ''' Timer3 only fire once an instance has been assigned to it.
     ''' </summary>
-    Friend WithEvents Timer3 As System.Windows.Forms.Timer
+    Friend WithEvents Timer3 As New System.Windows.Forms.Timer
 
     Private CI As CultureInfo
     ''' <summary>
@@ -172,49 +172,49 @@ Partial Friend Class frmDataexport
     ''' Nothing, numbers are 0 and Booleans are False. Readers of Value_Columns or Get_LIMS_Fields
     ''' must therefore allow for Nothing.
     ''' </summary>
-    Private Property Quanrantine_Path As String
+    Friend Property Quanrantine_Path As String
     Private Property Is_32_Bit_Process As Boolean
     Private Property Is_64_Bit_System As Boolean
-    Private Property Last_Guid As String
+    Friend Property Last_Guid As String
     Private Property Save_Classic_Excel_Format As Boolean
-    Private Property Table_Digits As Integer
-    Private Property Value_Columns As Integer()
-    Private Property Get_Method_Path As String
-    Private Property Connection_Type As Integer
-    Private Property Save_To_DB As Boolean
-    Private Property DataBase_Name As String
-    Private Property Table_Name As String
-    Private Property Connection_String As String
-    Private Property Show_Progressbar As Boolean
+    Friend Property Table_Digits As Integer
+    Friend Property Value_Columns As Integer()
+    Friend Property Get_Method_Path As String
+    Friend Property Connection_Type As Integer
+    Friend Property Save_To_DB As Boolean
+    Friend Property DataBase_Name As String
+    Friend Property Table_Name As String
+    Friend Property Connection_String As String
+    Friend Property Show_Progressbar As Boolean
     Private Property MN_Culture_String As String
-    Private Property Time_Format As String
-    Private Property Date_Format As String
-    Private Property dt_GUID As DataTable
-    Private Property ds_Adresse As DataSet
-    Private Property COM_List As String
-    Private Property Use_Logo As Boolean
-    Private Property Address_Path As String
-    Private Property Get_LIMS_Fields As String()
+    Friend Property Time_Format As String
+    Friend Property Date_Format As String
+    Friend Property dt_GUID As DataTable
+    Friend Property ds_Adresse As DataSet
+    Friend Property COM_List As String
+    Friend Property Use_Logo As Boolean
+    Friend Property Address_Path As String
+    Friend Property Get_LIMS_Fields As String()
     Private Property Is_Network_Available As Boolean
-    Private Property Use_GUID As Boolean
-    Private Property Out_Of_Range As Boolean
-    Private Property MN_Message As frmMN_Message
-    Private Property Is_Save As Boolean
-    Private Property Break As Boolean
-    Private Property Error_Number As Integer
-    Private Property Message_Number As Integer
-    Private Property Last_File_Name As String
-    Private Property Last_File_Path As String
-    Private Property Customer_Data_Path As String 'Pfad auslesen aus customer.xml
+    Friend Property Use_GUID As Boolean
+    Friend Property Out_Of_Range As Boolean
+    Friend Property MN_Message As frmMN_Message
+    Friend Property Is_Save As Boolean
+    Friend Property Break As Boolean
+    Friend Property Error_Number As Integer
+    Friend Property Message_Number As Integer
+    Friend Property Last_File_Name As String
+    Friend Property Last_File_Path As String
+    Friend Property Customer_Data_Path As String 'Pfad auslesen aus customer.xml
     Private Property Database_Path As String
     Private Property Change_Sample_Place As Boolean
     Private Property Open_Excel_OO As Boolean
-    Private Property Protocol_Language As String
+    Friend Property Protocol_Language As String
 #End Region
 
 
 #Region "Deklaration date und time"
-    Private Property netCDF_LOG_Path As String
+    Friend Property netCDF_LOG_Path As String
 
 #End Region
 

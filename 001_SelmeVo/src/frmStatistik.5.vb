@@ -111,7 +111,7 @@ Partial Friend Class frmStatistik
         Try
             cmdSuchen.Enabled = False
             Application.UseWaitCursor = True
-            MyParent.LookForPhotometer(Me.Name, frmDataexport.enumPhotometer.Undefined, Nothing)
+            MyParent.LookForPhotometer(Me.Name, frmDataexport.enumPhotometer.NotInitialized, Nothing)
 
             ' Only a PF3 gets the wavelength list and a fixed cuvette index 1. For any other
             ' result the search button stays enabled for another try.
@@ -440,9 +440,9 @@ Partial Friend Class frmStatistik
                 lstReg.SelectedIndex = 0
                 NeuBerechnen()
 
-                ' An "ERROR" status stops here before IsCalculated is set, so saving stays
+                ' An "Err" status stops here before IsCalculated is set, so saving stays
                 ' blocked.
-                If RegRechner.Status.IndexOf("ERROR") > -1 Then
+                If RegRechner.Status.IndexOf("ERR", StringComparison.OrdinalIgnoreCase) > -1 Then
                     MyParent.My_Error(MyParent._lang.GetLangVal(My.Resources.frmStatistik, "RegRechner.rminante"))
                     optWater.Enabled = True
                     optBlind.Enabled = True

@@ -1,0 +1,10 @@
+' TEMPORARY shell so the build runs; replaced by the real frmLIMS.vb.
+Friend Class frmLIMS : Inherits Form
+    Friend WriteOnly Property Set_My_Parent As frmDataexport
+        Set(value As frmDataexport)
+        End Set
+    End Property
+    Friend Sub _SetText()
+    End Sub
+
+End Class
