@@ -452,7 +452,7 @@ Partial Friend Class frmDataexport
     ''' </summary>
     Private Sub CheckSecurity()
         Try
-            _MNUser.Is_Authenticated = My.User.IsAuthenticated
+            _MNUser.Is_Authenticated = Security.Principal.WindowsIdentity.GetCurrent().IsAuthenticated
             Using sec As New clsWindowsSecurity()
                 sec.Set_My_Parent = Me
                 _MNUser.Is_Administrator = sec.Is_Run_As_Admin()

@@ -143,8 +143,8 @@ Partial Friend Class frmStatistik
             ToolTip1.SetToolTip(cmdDrucken, MyParent._lang.GetLangVal(My.Resources.frmStatistik, "ToolTipDrucken"))
             ToolTip1.SetToolTip(cmdAbbrechen, MyParent._lang.GetLangVal(My.Resources.frmStatistik, "ToolTipAbbrechen"))
             ToolTip1.SetToolTip(cmdSpeichern, MyParent._lang.GetLangVal(My.Resources.frmStatistik, "ToolTipSpeichern"))
-            ToolTip1.SetToolTip(cmdSaveToFile, MyParent._lang.GetLangVal(My.Resources.frmStatistik, "ToolTipSaveToFile"))
-            ToolTip1.SetToolTip(cmdLoadFromFile, MyParent._lang.GetLangVal(My.Resources.frmStatistik, "ToolTipLoadFromFile"))
+            ToolTip1.SetToolTip(cmdSaveToFile, MyParent._lang.GetLangVal(My.Resources.frmStatistik, "SaveToFile"))
+            ToolTip1.SetToolTip(cmdLoadFromFile, MyParent._lang.GetLangVal(My.Resources.frmStatistik, "LoadFromFile"))
             ToolTip1.SetToolTip(cmdSuchen, MyParent._lang.GetLangVal(My.Resources.frmStatistik, "ToolTipSuchen"))
             ToolTip1.SetToolTip(cmdLöschen, MyParent._lang.GetLangVal(My.Resources.frmStatistik, "ToolTipLoeschen"))
             ToolTip1.SetToolTip(cmdBeenden, MyParent._lang.GetLangVal(My.Resources.General, "CloseWindow"))
@@ -850,12 +850,14 @@ Partial Friend Class frmStatistik
     End Sub
 
     ''' <summary>
-    ''' An edited value refits a table that is already filled or calculated.
+    ''' A value the user edited (the current cell) refits a table that is already filled or
+    ''' calculated. Values written by code into other cells (Löschen, loading) do not.
     ''' </summary>
     Private Sub Grid1_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles Grid1.CellValueChanged
         Try
             If IsIntern OrElse Not LoadIsReady Then Exit Sub
-            If e.RowIndex < 0 Then Exit Sub
+            If e.RowIndex < 0 OrElse Grid1.CurrentCell Is Nothing Then Exit Sub
+            If e.RowIndex <> Grid1.CurrentCell.RowIndex OrElse e.ColumnIndex <> Grid1.CurrentCell.ColumnIndex Then Exit Sub
             If TableIsFilled OrElse IsCalculated Then NeuBerechnen()
         Catch ex As Exception
             WriteError("Sub Grid1_CellValueChanged", ex)

@@ -1,0 +1,65 @@
+Imports System.Threading
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Helpers of the tests: a fresh data folder for the program, the main window started as the
+''' program starts it, and an answerer for the modal dialogs the program shows.
+''' </summary>
+Friend Module TestSupport
+    ''' <summary>Texts of the modal dialogs shown since the last NewDataFolder.</summary>
+    Friend ReadOnly Dialogs As New List(Of String)
+    ''' <summary>Answers for the next message boxes (else OK) and texts for the next input boxes.</summary>
+    Friend ReadOnly Answers As New Queue(Of DialogResult)
+    Friend ReadOnly Inputs As New Queue(Of String)
+    Private WithEvents Watcher As New System.Windows.Forms.Timer With {.Interval = 50}
+    Private ReadOnly Beantwortet As New HashSet(Of Form)
+
+    ''' <summary>A new, empty data folder: Data_Path follows XDG_DATA_HOME under Mono.</summary>
+    Friend Function NewDataFolder() As String
+        Dim Ordner As String = Path.Combine(Path.GetTempPath(), "selmevo_test_" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(Ordner)
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Ordner)
+        Dialogs.Clear()
+        Answers.Clear()
+        Inputs.Clear()
+        Return Path.Combine(Ordner, "SelmeVo")
+    End Function
+
+    ''' <summary>Creates and shows the main window as My.Application does.</summary>
+    Friend Function StartMain() As SelmeVo.frmDataexport
+        Watcher.Start()
+        Dim Haupt As SelmeVo.frmDataexport = SelmeVo.My.MyProject.Forms.frmDataexport
+        Haupt.Show()
+        ' Without a window manager under Xvfb the window is never activated: raise it as one would.
+        GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Haupt, New Object() {EventArgs.Empty})
+        Pump()
+        Return Haupt
+    End Function
+
+    ''' <summary>Lets the window messages run for a while.</summary>
+    Friend Sub Pump(Optional ByVal Millisekunden As Integer = 300)
+        Dim Ende As Date = Now.AddMilliseconds(Millisekunden)
+        Do
+            Application.DoEvents()
+            Thread.Sleep(10)
+        Loop While Now < Ende
+    End Sub
+
+    ''' <summary>Answers each modal dialog once: input boxes from Inputs, message boxes from Answers (else OK).</summary>
+    Private Sub Watcher_Tick(sender As Object, e As EventArgs) Handles Watcher.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If Not f.Modal OrElse f.IsDisposed OrElse Not f.Visible OrElse Beantwortet.Contains(f) Then Continue For
+            Beantwortet.Add(f)
+            Dialogs.Add(f.Text & " | " & String.Join(" | ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+            Dim Eingabe() As Control = f.Controls.Find("TextBox1", True)
+            If Eingabe.Length > 0 Then
+                Eingabe(0).Text = If(Inputs.Count > 0, Inputs.Dequeue(), "Test")
+                CType(f.Controls.Find("cmdAusführen", True)(0), Button).PerformClick()
+                Continue For
+            End If
+            Dim Antwort As DialogResult = If(Answers.Count > 0, Answers.Dequeue(), DialogResult.OK)
+            Dim Knopf As Button = f.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.DialogResult = Antwort)
+            If Knopf IsNot Nothing Then Knopf.PerformClick() Else f.DialogResult = Antwort
+        Next
+    End Sub
+End Module
