@@ -11,6 +11,8 @@ Friend Module TestSupport
     ''' <summary>Answers for the next message boxes (else OK) and texts for the next input boxes.</summary>
     Friend ReadOnly Answers As New Queue(Of DialogResult)
     Friend ReadOnly Inputs As New Queue(Of String)
+    ''' <summary>Full paths to type into the next file dialogs (Cancel when empty).</summary>
+    Friend ReadOnly Files As New Queue(Of String)
     Private WithEvents Watcher As New System.Windows.Forms.Timer With {.Interval = 50}
     Private ReadOnly Beantwortet As New HashSet(Of Form)
 
@@ -22,6 +24,7 @@ Friend Module TestSupport
         Dialogs.Clear()
         Answers.Clear()
         Inputs.Clear()
+        Files.Clear()
         Return Path.Combine(Ordner, "SelmeVo")
     End Function
 
@@ -51,6 +54,17 @@ Friend Module TestSupport
             If Not f.Modal OrElse f.IsDisposed OrElse Not f.Visible OrElse Beantwortet.Contains(f) Then Continue For
             Beantwortet.Add(f)
             Dialogs.Add(f.Text & " | " & String.Join(" | ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+            Dim Dateiname As ComboBox = f.Controls.OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
+            If f.GetType.Name = "DialogForm" AndAlso Dateiname IsNot Nothing Then
+                ' A file dialog: the next path from Files, or Cancel when there is none.
+                If Files.Count = 0 Then
+                    f.Controls.OfType(Of Button).First(Function(b) b.Text = "Cancel").PerformClick()
+                Else
+                    Dateiname.Text = Files.Dequeue()
+                    f.Controls.OfType(Of Button).First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()
+                End If
+                Continue For
+            End If
             Dim Eingabe() As Control = f.Controls.Find("TextBox1", True)
             If Eingabe.Length > 0 Then
                 Eingabe(0).Text = If(Inputs.Count > 0, Inputs.Dequeue(), "Test")
