@@ -365,11 +365,12 @@ Class clsRemoteControl
             Dim ComNumbers As New List(Of Integer)
             Dim Ports As New Dictionary(Of Integer, String)
             For j As Integer = 0 To AllPortsList.GetUpperBound(0)
-                ' Port names must be three letters followed by a number, as in "COM12" giving 12.
-                ' A non-numeric tail, or a number that appears twice (Ports.Add), throws. The
+                ' The port number is the number the name ends in: "COM12" gives 12, "/dev/ttyUSB0" 0.
+                ' A name without one, or a number that appears twice (Ports.Add), throws. The
                 ' Catch then ends the whole search with the current Result.
-                ComNumbers.Add(CInt(AllPortsList(j).Substring(3)))
-                Ports.Add(CInt(AllPortsList(j).Substring(3)), AllPortsList(j))
+                Dim Nummer As Integer = CInt(Text.RegularExpressions.Regex.Match(AllPortsList(j), "\d+$").Value)
+                ComNumbers.Add(Nummer)
+                Ports.Add(Nummer, AllPortsList(j))
             Next
             ComNumbers.Sort()
 
@@ -394,8 +395,9 @@ Class clsRemoteControl
                 ComNumbers = New List(Of Integer)
                 Ports = New Dictionary(Of Integer, String)
                 For j As Integer = 0 To SerialPortsList.GetUpperBound(0)
-                    ComNumbers.Add(CInt(SerialPortsList(j).Substring(3)))
-                    Ports.Add(CInt(SerialPortsList(j).Substring(3)), SerialPortsList(j))
+                    Dim Nummer As Integer = CInt(Text.RegularExpressions.Regex.Match(SerialPortsList(j), "\d+$").Value)
+                    ComNumbers.Add(Nummer)
+                    Ports.Add(Nummer, SerialPortsList(j))
                 Next
                 ComNumbers.Sort()
                 If MyParent._EinstellungenFenster IsNot Nothing Then
@@ -1646,15 +1648,16 @@ Class clsRemoteControl
     End Function
 
     ''' <summary>
-    ''' Wavelength in nm: for the PF3 that of LED 1 to 3 of the block found, for the PF12+ that of its
-    ''' special filter. Without such data the number passed in is returned.
+    ''' Wavelength in nm: for the PF3 that of the LED code 1, 2 or 4 of a method (WL1 to WL3 of the
+    ''' block found), for the PF12+ that of its special filter. Without such data the number passed in
+    ''' is returned.
     ''' </summary>
     Friend Function Get_Wavelength(Index As Integer, IsPF3 As Boolean) As Integer
         If IsPF3 AndAlso MyPF3 IsNot Nothing Then
             Select Case Index
                 Case 1 : Return MyPF3.WL1
                 Case 2 : Return MyPF3.WL2
-                Case 3 : Return MyPF3.WL3
+                Case 4 : Return MyPF3.WL3
             End Select
         End If
         If Not IsPF3 AndAlso MyPF12P IsNot Nothing AndAlso MyPF12P.HasSpecialFilter Then Return MyPF12P.SpecialFilterWL
