@@ -1,4 +1,4 @@
-''' <summary>Job 1: start and close.</summary>
+''' <summary>Job 1: start and close; the settings and the language file the start rests on.</summary>
 Public Class StartTests
 
     <Fact>
@@ -12,7 +12,7 @@ Public Class StartTests
         Haupt.Close()
         Pump()
         Assert.True(File.Exists(Path.Combine(Daten, "ini", "ini.xml")))
-        Assert.False(File.Exists(Path.Combine(Daten, "errorlog", "error.log")))
+        Assert.False(File.Exists(Path.Combine(Daten, "errorlog", "error.crp")))
 
         Dialogs.Clear()
         Haupt = StartMain()
@@ -20,5 +20,44 @@ Public Class StartTests
         Assert.Empty(Dialogs)
         Haupt.Close()
         Pump()
+    End Sub
+
+    <Fact>
+    Public Sub SettingsAreReadBackAsSavedAndATamperedFileFallsBackToTheDefaults()
+        Dim Daten As String = NewDataFolder()
+        Dim Haupt = StartMain()
+        Haupt.Last_Com_Name = "COM7"
+        Haupt.Last_Photometer = SelmeVo.frmDataexport.enumPhotometer.PF3
+        Haupt.Close()
+        Pump()
+        Dim Ini As String = Path.Combine(Daten, "ini", "ini.xml")
+        Assert.DoesNotContain("COM7", File.ReadAllText(Ini))
+
+        Haupt = StartMain()
+        Assert.Equal("COM7", Haupt.Last_Com_Name)
+        Assert.Equal(SelmeVo.frmDataexport.enumPhotometer.PF3, Haupt.Last_Photometer)
+        Haupt.Close()
+        Pump()
+
+        File.AppendAllText(Ini, "x")
+        Haupt = StartMain()
+        Assert.Equal("COM1", Haupt.Last_Com_Name)
+        Assert.NotEmpty(Dialogs)
+        Haupt.Close()
+        Pump()
+    End Sub
+
+    <Fact>
+    Public Sub WithoutTheLanguageFileTheProgramCloses()
+        NewDataFolder()
+        Dim Mitgeliefert As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "language")
+        Directory.Move(Mitgeliefert, Mitgeliefert & ".weg")
+        Try
+            Dim Haupt = StartMain()
+            Assert.True(Haupt.IsDisposed)
+            Assert.Contains(Dialogs, Function(d) d.StartsWith("ERROR!"))
+        Finally
+            Directory.Move(Mitgeliefert & ".weg", Mitgeliefert)
+        End Try
     End Sub
 End Class

@@ -13,6 +13,8 @@ Friend Module TestSupport
     Friend ReadOnly Inputs As New Queue(Of String)
     ''' <summary>Full paths to type into the next file dialogs (Cancel when empty).</summary>
     Friend ReadOnly Files As New Queue(Of String)
+    ''' <summary>What to do, by form name, with such a dialog instead of answering it as below (e.g. click its own OK).</summary>
+    Friend ReadOnly Handlers As New Dictionary(Of String, Action(Of Form))
     Private WithEvents Watcher As New System.Windows.Forms.Timer With {.Interval = 50}
     Private ReadOnly Beantwortet As New HashSet(Of Form)
 
@@ -25,6 +27,7 @@ Friend Module TestSupport
         Answers.Clear()
         Inputs.Clear()
         Files.Clear()
+        Handlers.Clear()
         Return Path.Combine(Ordner, "SelmeVo")
     End Function
 
@@ -53,7 +56,13 @@ Friend Module TestSupport
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If Not f.Modal OrElse f.IsDisposed OrElse Not f.Visible OrElse Beantwortet.Contains(f) Then Continue For
             Beantwortet.Add(f)
-            Dialogs.Add(f.Text & " | " & String.Join(" | ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
+            If Handlers.ContainsKey(f.Name) Then
+                Handlers(f.Name)(f)
+                Continue For
+            End If
+            ' Mono's message box draws its text: it is in the field msgbox_text.
+            Dim Meldung As Reflection.FieldInfo = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Dialogs.Add(f.Text & " | " & If(Meldung Is Nothing, String.Empty, CStr(Meldung.GetValue(f)) & " | ") & String.Join(" | ", f.Controls.Cast(Of Control).Select(Function(c) c.Text)))
             Dim Dateiname As ComboBox = f.Controls.OfType(Of ComboBox).FirstOrDefault(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown)
             If f.GetType.Name = "DialogForm" AndAlso Dateiname IsNot Nothing Then
                 ' A file dialog: the next path from Files, or Cancel when there is none.

@@ -398,6 +398,9 @@ Partial Friend Class cmdNeu
             ' shows the user the value actually used.
             txtInitial.Text = txtInitial.Text.Replace(",", ".").Trim
             InitialValue = Val(txtInitial.Text)
+            ' The dilution methods (0 and 1) hide the initial value: their dilution already is the
+            ' share of the sample in percent.
+            If lstVerfahren.SelectedIndex < 2 Then InitialValue = 100
 
             If dtTox Is Nothing Then
                 Return

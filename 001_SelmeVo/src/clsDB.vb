@@ -247,10 +247,9 @@ Friend Class clsDB
             ' A file of 50 characters or fewer is ignored and the defaults stay in place.
             If Inhalt.Length > 50 Then
                 Zeilen = Inhalt.Split(Chr(13))
-                ' The file needs exactly 20 entries, i.e. 19 CRs. A line break after the last
-                ' entry adds a 21st element, and then the whole file is ignored. Slots 20 and 21
-                ' are never set from the file, so row columns 19 and 20 are not written.
-                If Zeilen.GetUpperBound(0) = 19 Then
+                ' The file needs exactly 22 entries (slots 0..21), i.e. 21 CRs. A line break
+                ' after the last entry adds a 23rd element, and then the whole file is ignored.
+                If Zeilen.GetUpperBound(0) = 21 Then
                     'korrekte Anzahl
                     For i As Integer = 0 To Zeilen.GetUpperBound(0)
                         Zeilen(i) = Zeilen(i).Replace(Chr(10), String.Empty)

@@ -37,7 +37,7 @@ Friend Class clsFP100
 #Region " IMN_Class "
 
     ' ReSharper disable once InconsistentNaming
-    Private WriteOnly Property Set_My_Parent As frmDataexport
+    Friend WriteOnly Property Set_My_Parent As frmDataexport
         Set
             MyParent = Value
             ' The search runs here and not in New, because it needs MyParent for the port list and
@@ -589,7 +589,8 @@ Friend Class clsFP100
         Try
             If Me.Is_Disposed Then Exit Sub
             Application.DoEvents()
-            Dim Input As String = Me.Com1.ReadExisting
+            ' Only what is already there is read: under Mono ReadExisting without data waits for the next character.
+            Dim Input As String = If(Me.Com1.BytesToRead > 0, Me.Com1.ReadExisting, String.Empty)
             ' Any chunk that contains the sent command text is dropped whole, so an echo of the
             ' command is not stored as the reply.
             If Input.IndexOf(Me.Command, StringComparison.CurrentCulture) = -1 AndAlso Input <> String.Empty Then
@@ -602,7 +603,7 @@ Friend Class clsFP100
             clsRemoteControl.Sleep(CInt(Sekunden / 2))
             Application.DoEvents()
 
-            Input = Me.Com1.ReadExisting
+            Input = If(Me.Com1.BytesToRead > 0, Me.Com1.ReadExisting, String.Empty)
             If Input.IndexOf(Me.Command, StringComparison.CurrentCulture) = -1 AndAlso Input <> String.Empty Then
                 Me.ComEingang &= Input
                 Input = String.Empty
@@ -610,7 +611,7 @@ Friend Class clsFP100
 
             clsRemoteControl.Sleep(CInt(Sekunden / 2))
             Application.DoEvents()
-            Input = Me.Com1.ReadExisting
+            Input = If(Me.Com1.BytesToRead > 0, Me.Com1.ReadExisting, String.Empty)
             If Input.IndexOf(Me.Command, StringComparison.CurrentCulture) = -1 AndAlso Input <> String.Empty Then
                 Me.ComEingang &= Input
             End If

@@ -466,12 +466,12 @@ Friend Class clsMessageWriter
                         Results.Path = String.Empty
                         Results.Result = DialogResult.Cancel
                     Else
-                        Last_Path = Results.Path.Substring(0, Results.Path.LastIndexOf("\", StringComparison.Ordinal))
-                        Last_File = Results.Path.Substring(Results.Path.LastIndexOf("\", StringComparison.Ordinal) + 1)
+                        Last_Path = Results.Path.Substring(0, Results.Path.LastIndexOfAny({"\"c, "/"c}))
+                        Last_File = Results.Path.Substring(Results.Path.LastIndexOfAny({"\"c, "/"c}) + 1)
                     End If
                 Else
-                    Last_Path = Results.Path.Substring(0, Results.Path.LastIndexOf("\", StringComparison.Ordinal))
-                    Last_File = Results.Path.Substring(Results.Path.LastIndexOf("\", StringComparison.Ordinal) + 1)
+                    Last_Path = Results.Path.Substring(0, Results.Path.LastIndexOfAny({"\"c, "/"c}))
+                    Last_File = Results.Path.Substring(Results.Path.LastIndexOfAny({"\"c, "/"c}) + 1)
                 End If
             End If
             Return Results

@@ -800,7 +800,7 @@ Class clsRemoteControl
             MakeNewCom()
             ComEingang = String.Empty
             _Com1.Encoding = System.Text.Encoding.ASCII
-            _Com1.DiscardNull = True
+            ' NUL bytes are dropped from the text below: Mono's SerialPort does not implement DiscardNull.
             If Not _Com1.IsOpen Then
                 _Com1.Open()
                 _Com1.DiscardInBuffer()
@@ -894,7 +894,7 @@ Class clsRemoteControl
                 ComEingang = "ERROR"
                 Status = False
             Else
-                ComEingang = CorrectCharacters(ComEingang)
+                ComEingang = CorrectCharacters(ComEingang.Replace(Chr(0), String.Empty))
             End If
         Catch ex As Exception
             WriteError("Function GetMemAll", ex)

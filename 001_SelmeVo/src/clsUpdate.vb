@@ -271,9 +271,11 @@ Friend Class clsUpdate
             dir.CopyHere(itemList, Nothing)
             Me.ULog.Append(" - copy successfull" & vbCrLf)
 
-            Marshal.FinalReleaseComObject(itemList)
-            Marshal.FinalReleaseComObject(item)
-            Marshal.FinalReleaseComObject(dir)
+            If Marshal.IsComObject(dir) Then ' unter Mono ist die Shell ein .NET-Objekt (kein COM), Freigeben ginge nicht
+                Marshal.FinalReleaseComObject(itemList)
+                Marshal.FinalReleaseComObject(item)
+                Marshal.FinalReleaseComObject(dir)
+            End If
             Me.ULog.Append(" - shell resources released" & vbCrLf)
         Catch e As Exception
             WriteError("Sub ShellCopy", e)

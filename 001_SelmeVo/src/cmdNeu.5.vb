@@ -182,7 +182,6 @@ Partial Class cmdNeu
 
         Try
             RowIndex = dtTox.Rows.Count
-            N2 = RowIndex - NULLStandards 'mit Nullproben
             CntDeleted = 0
             ' Grid1.Rows is read with the same index as dtTox.Rows, so the grid must show the
             ' table rows in table order.

@@ -487,17 +487,22 @@ Partial Friend Class cmdNeu
                     Me.lstUnit.SelectedIndex = CInt(sah1(1))
                     Me.lstVerfahren.SelectedIndex = CInt(sah1(2))
 
-                    ' The checkbox states are held in locals that shadow the controls and are
-                    ' applied only after the rows are added, so the table is already filled when
-                    ' the checkboxes change.
+                    ' The checkbox states are held in locals that shadow the controls. The time
+                    ' boxes are applied only after the rows are added, so the table is already
+                    ' filled when they change. Simulation comes first: switching it swaps or
+                    ' refills the table and the texts, which the file then overwrites.
                     Dim chkMin5 As Boolean = CBool(sah1(3))
                     Dim chkMin15 As Boolean = CBool(sah1(4))
                     Dim chkMin30 As Boolean = CBool(sah1(5))
                     Dim chkSimulation As Boolean = CBool(sah1(6))
+                    Me.chkSimulation.Checked = chkSimulation
 
                     Me.txtInitial.Text = sah1(7)
                     Me.txtProbe.Text = sah1(8)
                     Me.txtLOT.Text = sah1(9)
+                    ' The list boxes above may have built a new table (InitializeGrid): the rows
+                    ' go into the one the grid shows now.
+                    dt = Me.dtTox
                     dt.Rows.Clear()
                     Dim i As Integer
                     For i = 1 To sah.GetUpperBound(0)
@@ -561,7 +566,6 @@ Partial Friend Class cmdNeu
                     Me.chkMin5.Checked = chkMin5
                     Me.chkMin15.Checked = chkMin15
                     Me.chkMin30.Checked = chkMin30
-                    Me.chkSimulation.Checked = chkSimulation
 
 
                 End If

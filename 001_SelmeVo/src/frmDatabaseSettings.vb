@@ -17,8 +17,8 @@ Partial Friend Class frmDatabaseSettings
     Private DefPath As String = String.Empty
 
     'Feldbeschreibung
-    Private IntName(14), IntType(14) As String
-    Private IntLength(14) As Int32
+    Private IntName(21), IntType(21) As String
+    Private IntLength(21) As Int32
 
     'DB-connection
     Private sqlconnection As System.Data.SqlClient.SqlConnection
@@ -202,6 +202,13 @@ Partial Friend Class frmDatabaseSettings
             Me.IntName(12) = "serial_number" : Me.IntType(12) = "string" : Me.IntLength(12) = 20
             Me.IntName(13) = "digits" : Me.IntType(13) = "integer" : Me.IntLength(13) = 0
             Me.IntName(14) = "send" : Me.IntType(14) = "boolean" : Me.IntLength(14) = 20
+            Me.IntName(15) = "std_conc" : Me.IntType(15) = "double" : Me.IntLength(15) = 0
+            Me.IntName(16) = "std_conc_de" : Me.IntType(16) = "double" : Me.IntLength(16) = 0
+            Me.IntName(17) = "lot_test" : Me.IntType(17) = "string" : Me.IntLength(17) = 20
+            Me.IntName(18) = "lot_std" : Me.IntType(18) = "string" : Me.IntLength(18) = 20
+            Me.IntName(19) = "iqc_m_counter" : Me.IntType(19) = "integer" : Me.IntLength(19) = 0
+            Me.IntName(20) = "iqc_d_counter" : Me.IntType(20) = "integer" : Me.IntLength(20) = 0
+            Me.IntName(21) = "absorption" : Me.IntType(21) = "double" : Me.IntLength(21) = 0
 
             'liST CONNECTING STRINGS
             Me.ReadConnectingStrings()
@@ -390,9 +397,9 @@ Partial Friend Class frmDatabaseSettings
                 ' parsing.
                 Dim felder() As String = inhalt.Split(ControlChars.CrLf)
                 Dim DRow As DataRow = Nothing
-                ' The field file must have exactly 20 lines (upper bound 19); any other count
+                ' The field file must have exactly 22 lines (upper bound 21); any other count
                 ' falls back to the defaults.
-                If felder.GetUpperBound(0) <> 19 Then
+                If felder.GetUpperBound(0) <> 21 Then
                     Me.FelderInitialisieren()
                     Exit Sub
                 End If
@@ -512,7 +519,7 @@ Partial Friend Class frmDatabaseSettings
             Dim DRow As DataRow
             ' One row per field: the database name and type default to the internal ones, and
             ' saving is switched on.
-            For i As Int32 = 0 To 19
+            For i As Int32 = 0 To 21
                 DRow = Me.dt.NewRow
                 DRow(0) = i + 1
                 DRow(1) = Me.IntName(i)
@@ -534,7 +541,7 @@ Partial Friend Class frmDatabaseSettings
         Dim Inhalt As String = String.Empty
         Try
             Dim dr As DataRow
-            For i As Int32 = 0 To 19
+            For i As Int32 = 0 To 21
                 dr = dt.Rows(i)
                 ' The values are written in the same column order that ReadFieldNames parses.
                 ' Booleans are written as "True" or "False", which CBool reads back.

@@ -428,7 +428,7 @@ Partial Friend Class frmDataexport
     ''' <summary>
     ''' Writes the LIMS settings to ini\lims.xml under the program folder, in up to three tables.
     ''' </summary>
-    Private Sub SaveLIMSSettings()
+    Friend Sub SaveLIMSSettings()
         Try
             If Me.IsDisposed Then Exit Sub
             Using ds As New DataSet() With {.Locale = CI}

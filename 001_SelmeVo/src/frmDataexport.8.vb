@@ -188,9 +188,9 @@ Partial Friend Class frmDataexport
         Dim dt As DataTable = ds.Tables.Add("LeftTable")
         Dim Spalten As String
         If IsPF3 Then
-            Spalten = "INDEX:I;METHOD_NUMBER:I;METHOD_NAME:S;BLOCK_TYPE:I;E0:F;FOLLOWING_TEST_NUMBER:I;IS_ACTIVE:B;IS_IN_DEVICE:B;IS_LOCALE:B;LED:I;MAXVAL:F;MINVAL:F;NEED_ZERO:B;NO_CALC_SWITCH:B;NO_ONE_TIME_ZERO:B;OFFSET_INDEX:I;REAKTION_TIME:I;SHOW_IN_MENUE:B;USE_20_80:B;DIGITS:I;UNIT_INDEX:I;X0:F;X1:F;X2:F;X3:F;X4:F;XLN:F;CREATED:S;CREATED_BY:S;DELETED:B"
+            Spalten = "METHOD_ID:I;METHOD_NUMBER:I;METHOD_NAME:S;BLOCK_TYPE:I;E0:F;FOLLOWING_TEST_NUMBER:I;IS_ACTIVE:B;IS_IN_DEVICE:B;IS_LOCALE:B;LED:I;MAXVAL:F;MINVAL:F;NEED_ZERO:B;NO_CALC_SWITCH:B;NO_ONE_TIME_ZERO:B;OFFSET_INDEX:I;REAKTION_TIME:I;SHOW_IN_MENUE:B;USE_20_80:B;DIGITS:I;UNIT_INDEX:I;X0:F;X1:F;X2:F;X3:F;X4:F;XLN:F;CREATED:S;CREATED_BY:S;DELETED:B"
         Else
-            Spalten = "INDEX:I;METHOD_ID:I;METHOD_NUMBER:I;METHOD_NAME:S;FORM:S;FILTER:I;MINVAL:F;MAXVAL:F;DIGITS:I;UNIT_INDEX:I;X0:F;X1:F;X2:F;X3:F;X4:F;XLN:F;CREATED:S;CREATED_BY:S;DELETED:B"
+            Spalten = "METHOD_ID:I;METHOD_NUMBER:I;METHOD_NAME:S;FORM:S;FILTER:I;MINVAL:F;MAXVAL:F;DIGITS:I;UNIT_INDEX:I;X0:F;X1:F;X2:F;X3:F;X4:F;XLN:F;CREATED:S;CREATED_BY:S;DELETED:B"
         End If
         For Each Spalte As String In Spalten.Split(";"c)
             Dim Teile() As String = Spalte.Split(":"c)
@@ -296,11 +296,12 @@ Partial Friend Class frmDataexport
 
     ''' <summary>
     ''' Verschlüsselt (Encrypt = True) oder entschlüsselt eine Einstellungsdatei an Ort und Stelle. Die
-    ''' verschlüsselte Datei trägt hinter dem Text dessen Hash. Beim Entschlüsseln gibt eine Datei ohne
+    ''' verschlüsselte Datei trägt hinter dem Text und dem Abschluss ChrW(1) x 3 (wie die Methodendateien, so
+    ''' liest clsEncryptor.Decrypt sie auch direkt) dessen Hash. Beim Entschlüsseln gibt eine Datei ohne
     ''' gültigen Hash False und bleibt, wie sie ist.
     ''' </summary>
     Friend Function EncryptIni(ByVal Pfad As String, ByVal Encrypt As Boolean) As Boolean
-        Const Trenner As String = "|#|"
+        Const Trenner As String = ChrW(1) & ChrW(1) & ChrW(1)
         Try
             If Not File.Exists(Pfad) Then Return False
             Dim Enc As System.Text.Encoding = System.Text.Encoding.GetEncoding(My.Resources.EncWindows1252)
@@ -408,9 +409,14 @@ Partial Friend Class frmDataexport
         End Try
     End Sub
 
-    ''' <summary>Versionsvergleich "a.b.c.d": True, wenn NeueVersion höher ist.</summary>
+    ''' <summary>
+    ''' Versionsvergleich: True, wenn NeueVersion höher ist. Versionen wie clsDataProductVersion sie schreibt,
+    ''' "V a.b.c" oder "V a.b.c-rcN" (das "V " darf fehlen); N zählt als vierte Stelle.
+    ''' </summary>
     Private Function IstNeuer(ByVal NeueVersion As String, ByVal AlteVersion As String) As Boolean
         Dim Neu As Version = Nothing, Alt As Version = Nothing
+        NeueVersion = NeueVersion.Replace("V ", "").Replace("-rc", ".")
+        AlteVersion = AlteVersion.Replace("V ", "").Replace("-rc", ".")
         If Not Version.TryParse(NeueVersion.Trim, Neu) OrElse Not Version.TryParse(AlteVersion.Trim, Alt) Then Return False
         Return Neu > Alt
     End Function

@@ -21,6 +21,11 @@ Partial Friend Class frmDataexport
         ShowChild(_EinstellungenFenster, Function() New frmEinstellungen With {.Set_My_Parent = Me})
     End Sub
 
+    ''' <summary>Die Datenbank-Einstellungen; geöffnet aus dem Einstellungsfenster.</summary>
+    Friend Sub OpenDatabaseSettings()
+        ShowChild(DatabaseSettingsFenster, Function() New frmDatabaseSettings With {.Set_My_Parent = Me})
+    End Sub
+
     Private Sub mnEinstellungen_Click(sender As Object, e As EventArgs) Handles mnEinstellungen.Click, btnSettings.Click
         OpenEinstellungen()
     End Sub
@@ -124,14 +129,14 @@ Partial Friend Class frmDataexport
         ShowChild(MethodenFenster, Function() New frmMethodCenter With {.Set_My_Parent = Me})
     End Sub
 
-    ''' <summary>Schreibt die Methoden des Photometers als Kundendatei, die mnImportMethods liest.</summary>
+    ''' <summary>Schreibt die Methodendatenbank des PC (PF3, beim PF12+ dessen) als Kundendatei, die mnImportMethods liest.</summary>
     Private Sub mnExportMethods_Click(sender As Object, e As EventArgs) Handles mnExportMethods.Click
         Try
             Dim ds As DataSet = If(Present_Photometer = enumPhotometer.PF12P, Get_Special_PF12P_Methods_Data_Set, Get_Special_PF3_Methods_Data_Set)
             EncryptIni(If(Present_Photometer = enumPhotometer.PF12P, SpezialPF12PMethodenPfad, SpezialPF3MethodenPfad), True)
             Dim Ergebnis As OpenPathResult = _Writer.GetSavePath(_lang.GetLangVal(My.Resources.frmMethodCenter, "MenueItem"), My.Resources.DialogFilterXML, My.Resources.ExtXML, Customer_Data_Path, "customer_methods." & My.Resources.ExtXML, 1, True)
             If Ergebnis.Result <> DialogResult.OK Then Return
-            _Writer.DS_Save_XML(Ergebnis.Path, ds, Nothing)
+            _Writer.DS_Save_XML(Ergebnis.Path, ds, System.Text.Encoding.GetEncoding(My.Resources.EncWindows1252))
             _Writer.Save_Message = "   - customer methods exported to " & Ergebnis.Path
         Catch ex As Exception
             WriteError("Sub mnExportMethods_Click", ex)

@@ -600,14 +600,14 @@ Partial Friend Class frmMethodCenter
                     If f = DialogResult.Cancel OrElse f = DialogResult.Abort Then
                         DirName = String.Empty
                     Else
+                        DirName = .SelectedPath
                         If Decrypt Then
                             Dim Data As String = MyParent._Writer.ReadText(Methodenpfad, IO.FileMode.Open, GetEncoding(My.Resources.EncWindows1252))
                             MyParent._Encryptor.Set_Data = Data
                             MyParent._Encryptor.Decrypt()
                             Data = MyParent._Encryptor.Get_Data
-                            MyParent._Writer.SaveText(Data, DirName & OFileName, IO.FileMode.Create, GetEncoding(My.Resources.EncWindows1252))
+                            MyParent._Writer.SaveText(Data, IO.Path.Combine(DirName, OFileName), IO.FileMode.Create, GetEncoding(My.Resources.EncWindows1252))
                         Else
-                            DirName = .SelectedPath
                             ' File.Copy does not overwrite, so a file of the same name in the
                             ' chosen folder throws. The error is logged and no backup message is
                             ' written.
@@ -1639,6 +1639,12 @@ Partial Friend Class frmMethodCenter
                 cmdReload.Visible = False
             Else
                 Media.SystemSounds.Hand.Play()
+                cmdReload.Enabled = True
+            End If
+            ' Found now: the database of the photometer and the menus as Load sets them for one.
+            If MyParent.Present_Photometer = frmDataexport.enumPhotometer.PF3 OrElse MyParent.Present_Photometer = frmDataexport.enumPhotometer.PF12P Then
+                If ds1 Is Nothing Then Call OpenDataFile()
+                Call EnableContextMenu()
             End If
             Call CheckDataGrids()
         Catch ex As Exception

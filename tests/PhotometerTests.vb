@@ -1,0 +1,63 @@
+Imports SelmeVo
+
+''' <summary>
+''' Jobs 2 and 3: the settings window and the search for the photometer, reading its memory into an
+''' encrypted netCDF original, and opening and restoring originals; against the photometer stand-in
+''' (stubs/photometer) on a pseudo-terminal.
+''' </summary>
+Public Class PhotometerTests
+    Private Shared ReadOnly Photometer As String = Path.Combine(RepoRoot, "stubs", "photometer", "photometer.py")
+    Private Const Speichertext As String = "Nr;Test;Wert;Einheit" & vbCrLf & "1;Nitrat;12.5;mg/l" & vbCrLf & "2;Phosphat;0.80;mg/l" & vbCrLf
+    Private Shared ReadOnly Rahmen() As Char = {ChrW(2), ChrW(3), ControlChars.Cr, ControlChars.Lf}
+
+    ''' <summary>A port the search walks (SerialPort.GetPortNames lists /dev/ttyS*), of this test run only.</summary>
+    Private Shared Function SuchPort() As String
+        Return "/dev/ttyS" & (100 + Process.GetCurrentProcess().Id Mod 800).ToString(Globalization.CultureInfo.InvariantCulture)
+    End Function
+
+    Private Shared Function Anzeige(ByVal Haupt As frmDataexport) As String
+        Return Haupt.MdiChildren.OfType(Of frmAnzeige)().Single().txtAnzeige.Text
+    End Function
+
+    <Fact>
+    Public Sub TheSearchFindsThePhotometerAndItsMemoryBecomesAnOriginalThatOpensWithTheSameText()
+        Dim Daten As String = NewDataFolder()
+        Dim Speicher As String = Path.Combine(Daten, "..", "speicher.txt")
+        File.WriteAllText(Speicher, Speichertext)
+        Dim Port As String = SuchPort()
+        Dim Geraet As Process = StartDevice(Port, "python3", Photometer, "--model", "PF3", "--serial", "4711", "--memory", Speicher)
+        Try
+            Dim Haupt = StartMain()
+            Haupt.mnEinstellungen.PerformClick()
+            Dim Einstellungen As frmEinstellungen = Haupt._EinstellungenFenster
+            Einstellungen.lstPhotometer.SelectedItem = frmDataexport.enumPhotometer.PF3
+            Einstellungen.cmdSuchen.PerformClick()
+            Assert.Contains("NPF3A4711 - " & Port, Einstellungen.lblCheck2.Text)
+            Einstellungen.cmdOK.PerformClick()
+            Assert.Equal(Port, Haupt.Last_Com_Name)
+
+            Haupt.btnLesen.PerformClick()
+            Dim Gelesen As String = Anzeige(Haupt)
+            Assert.Equal(Speichertext.Trim(Rahmen), Gelesen.Trim(Rahmen))
+            Dim Original As String = Directory.GetFiles(Path.Combine(Daten, "originals"), "offline_*.nc").Single()
+
+            Files.Enqueue(Original)
+            Haupt.mn_Ooffline.PerformClick()
+            Assert.Contains("data_origin : ", Anzeige(Haupt))
+            Assert.EndsWith(Speichertext.Trim(Rahmen), Anzeige(Haupt).Trim(Rahmen))
+            Files.Enqueue(Original)
+            Haupt.mn_O2offline.PerformClick()
+            Assert.Equal(Speichertext.Trim(Rahmen), Anzeige(Haupt).Trim(Rahmen))
+            Haupt.Close()
+            Pump()
+
+            Haupt = StartMain()
+            Assert.Equal(Port, Haupt.Last_Com_Name)
+            Assert.Equal(frmDataexport.enumPhotometer.PF3, Haupt.Last_Photometer)
+            Haupt.Close()
+            Pump()
+        Finally
+            StopDevice(Geraet)
+        End Try
+    End Sub
+End Class
