@@ -6,9 +6,10 @@ Public Class LimsTests
     Implements IDisposable
 
     Private ReadOnly Prozesse As New List(Of Process)
+    Private ReadOnly Geräte As New List(Of Process)
     Private ReadOnly Zusatzwerte As New Queue(Of String)
     Private WithEvents Zusatzfenster As New Timer With {.Interval = 50, .Enabled = True}
-    Private ReadOnly Lis As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "stubs", "lims", "lis.py"))
+    Private ReadOnly Lis As String = Path.Combine(RepoRoot, "stubs", "lims", "lis.py")
     Private Const STX As Char = ChrW(2), ETX As Char = ChrW(3)
 
     ''' <summary>Answers frmAddFenster, field by field, from Zusatzwerte.</summary>
@@ -57,15 +58,9 @@ Public Class LimsTests
         Return p
     End Function
 
-    ''' <summary>The LIS stand-in on the device end of a pty pair whose program end is the link Port in the working folder.</summary>
+    ''' <summary>The LIS stand-in on a serial pty pair (stubs/serial) whose program end is Port in the working folder.</summary>
     Private Sub StartSerialLis(ByVal Port As String, ByVal Ausgabe As String, ByVal Antworten As Boolean)
-        Dim Geräteseite As String = Path.Combine(Path.GetTempPath(), "selmevo_pty_" & Guid.NewGuid.ToString("N"))
-        Prozesse.Add(Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=" & Port & " pty,raw,echo=0,link=" & Geräteseite) With {.UseShellExecute = False}))
-        Dim Ende As Date = Now.AddSeconds(5)
-        Do Until File.Exists(Port) AndAlso File.Exists(Geräteseite) OrElse Now > Ende
-            Threading.Thread.Sleep(20)
-        Loop
-        StartLis("""" & Ausgabe & """ " & If(Antworten, "--answer ", "") & Geräteseite).StandardOutput.ReadLine()
+        Geräte.Add(StartDevice(Port, If(Antworten, {"python3", Lis, Ausgabe, "--answer"}, {"python3", Lis, Ausgabe})))
     End Sub
 
     Private Function WaitForFile(ByVal Datei As String, ByVal Länge As Integer) As String
@@ -192,32 +187,36 @@ Public Class LimsTests
     ''' that does not answer leaves a timeout in the error log.
     ''' </summary>
     <Fact>
-    Public Sub ARowSentOverTheSerialLineReachesTheLisAndAMissingAnswerIsLogged()
+    Public Sub RowsSentOverTheSerialLineReachTheLisAndAMissingAnswerIsLogged()
         NewDataFolder()
-        Dim Ausgabe As String = Path.GetTempFileName()
-        StartSerialLis("COM19", Ausgabe, True)
+        Dim Satz As String = "1;Probe 7;12.35" & vbCrLf
+        Dim Antwortend As String = Path.GetTempFileName(), Stumm As String = Path.GetTempFileName()
+        StartSerialLis("COM19", Antwortend, True)
+        StartSerialLis("COM20", Stumm, False)
         Dim Haupt = StartMain()
         PlainRecord(Haupt, 2)
         Haupt._LIMS.COMPort = 18
         Haupt._LIMS.IsBidirectional = True
         Dim Online = OnlineWithRow(Haupt)
         Online.btnLIMS.PerformClick()
-        Assert.Equal("1;Probe 7;12.35" & vbCrLf, WaitForFile(Ausgabe, 17))
+        Online.btnLIMS.PerformClick()
+        Assert.Equal(Satz & Satz, WaitForFile(Antwortend, 34))
         Assert.DoesNotContain("no answer", File.ReadAllText(Haupt._Writer.Error_Log_Path))
 
-        StartSerialLis("COM20", Ausgabe, False)
         Haupt._LIMS.COMPort = 19
         Online.btnLIMS.PerformClick()
-        Assert.Equal(("1;Probe 7;12.35" & vbCrLf) & ("1;Probe 7;12.35" & vbCrLf), WaitForFile(Ausgabe, 34))
+        Assert.Equal(Satz, WaitForFile(Stumm, 17))
         Assert.Contains("timeout error during bidirectional connection : no answer", File.ReadAllText(Haupt._Writer.Error_Log_Path))
         Haupt.Close()
         Pump()
-        File.Delete(Ausgabe)
+        File.Delete(Antwortend)
+        File.Delete(Stumm)
     End Sub
 
     ''' <summary>The stand-ins end, and lims.xml in the program folder goes, so other tests start with the defaults.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         Zusatzfenster.Dispose()
+        Geräte.ForEach(AddressOf StopDevice)
         For Each p As Process In Enumerable.Reverse(Prozesse)
             If Not p.HasExited Then p.Kill()
             p.WaitForExit()

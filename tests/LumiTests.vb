@@ -20,13 +20,25 @@ Public Class LumiTests
         Pump(100)
     End Sub
 
+    ''' <summary>RLU: a click into the status column of the first rows marks them as controls (NUL).</summary>
+    Private Shared Sub Kontrollen(ByVal L As SelmeVo.cmdNeu, ByVal Anzahl As Integer)
+        Dim Klick As Reflection.MethodInfo = GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        For Zeile As Integer = 0 To Anzahl - 1
+            Klick.Invoke(L.Grid1, New Object() {New DataGridViewCellEventArgs(2, Zeile)})
+        Next
+    End Sub
+
     Private Shared Function Spalte(ByVal L As SelmeVo.cmdNeu, ByVal Name As String) As String()
         Return L.Grid1.Rows.Cast(Of DataGridViewRow).Select(Function(r) Convert.ToString(r.Cells(Name).Value, Globalization.CultureInfo.InvariantCulture)).ToArray()
     End Function
 
-    ''' <summary>A result the window keeps for the protocol only (EC20, correction factor, pairs used).</summary>
+    Private Shared Function Sichtbar(ByVal L As SelmeVo.cmdNeu) As String()
+        Return L.Grid1.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).Select(Function(c) c.Name & "=" & String.Join(";", Spalte(L, c.Name))).ToArray()
+    End Function
+
+    ''' <summary>A result the window keeps for the protocol only (EC20, correction factor).</summary>
     Private Shared Function Ergebnis(ByVal L As SelmeVo.cmdNeu, ByVal Feld As String) As Double
-        Return CDbl(GetType(SelmeVo.cmdNeu).GetField(Feld, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).GetValue(L))
+        Return CDbl(GetType(SelmeVo.cmdNeu).GetField(Feld, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(L))
     End Function
 
     Private Shared Function Pixel(ByVal Bild As Image, ByVal Farbe As Color) As Integer
@@ -44,36 +56,41 @@ Public Class LumiTests
     Public Sub BioToxSeriesGivesTheHandWorkedEC50AndEC20DrawsBothChartsAndPrintsTheProtocol()
         NewDataFolder()
         Dim Haupt = StartMain()
-        Dim L = OpenWindow(Haupt)
-        Dim Kreise As Integer = Pixel(L.Picture2.Image, Color.Cyan)
+        Try
+            Dim L = OpenWindow(Haupt)
+            Dim Kreise As Integer = Pixel(L.Picture2.Image, Color.Cyan)
 
-        ' Dilution acc. EN: 16 rows, the first (0.3539 % -> gamma 0.0036) is not used, 15 pairs.
-        Simulation(L, 0)
-        Assert.Equal("-", Spalte(L, SelmeVo.My.Resources.Status)(0))
-        Assert.Equal({"0.0036", "1.8885"}, {Spalte(L, SelmeVo.My.Resources.Gamma_30)(0), Spalte(L, SelmeVo.My.Resources.Gamma_30)(15)})
-        Assert.Equal("LOG C = 1.087 x LOG G + 1.274", L.lblErgebnis_1.Text)
-        Assert.Equal("EC(50) = 18.777 %", L.lblErgebnis_2.Text)
-        Assert.Equal(4.163, Ergebnis(L, "EC_20"), 3)
-        ' Against the dilution the share of the sample in % is the dilution itself.
-        Assert.Equal(18.777, Ergebnis(L, "EC_50_Pro"), 3)
-        Assert.Equal(15, L.N2)
-        Assert.True(Pixel(L.Picture1.Image, Color.Blue) > 0)
-        Assert.True(Pixel(L.Picture2.Image, Color.Cyan) > Kreise)
+            ' Dilution acc. EN: 16 rows, the first (0.3539 % -> gamma 0.0036) is not used: 15 pairs.
+            Simulation(L, 0)
+            Assert.Equal("-", Spalte(L, SelmeVo.My.Resources.Status)(0))
+            Assert.Equal({"0.0036", "1.8885"}, {Spalte(L, SelmeVo.My.Resources.Gamma_30)(0), Spalte(L, SelmeVo.My.Resources.Gamma_30)(15)})
+            Assert.Equal("LOG C = 1.087 x LOG G + 1.274", L.lblErgebnis_1.Text)
+            Assert.Equal("EC(50) = 18.777 %", L.lblErgebnis_2.Text)
+            Assert.Equal(4.163, Ergebnis(L, "EC_20"), 3)
+            ' Against the dilution, the share of the sample in % (the protocol's value) is the dilution itself.
+            Assert.Equal(18.777, Ergebnis(L, "EC_50_Pro"), 3)
+            Assert.Equal(15, L.N2)
+            ' Both charts: the fitted line (blue) and the 30-minute points (cyan circles).
+            Assert.True(Pixel(L.Picture1.Image, Color.Blue) > 0)
+            Assert.True(Pixel(L.Picture2.Image, Color.Cyan) > Kreise)
 
-        L.PrintDocument1.PrintController = New Printing.PreviewPrintController
-        L.cmdPrint.PerformClick()
-        Assert.Single(CType(L.PrintDocument1.PrintController, Printing.PreviewPrintController).GetPreviewPageInfo())
-        L.chkPrintValues.Checked = True
-        L.cmdPrint.PerformClick()
-        Assert.Equal(2, CType(L.PrintDocument1.PrintController, Printing.PreviewPrintController).GetPreviewPageInfo().Length)
+            L.PrintDocument1.PrintController = New Printing.PreviewPrintController
+            L.cmdPrint.PerformClick()
+            Assert.Single(CType(L.PrintDocument1.PrintController, Printing.PreviewPrintController).GetPreviewPageInfo())
+            L.chkPrintValues.Checked = True
+            L.cmdPrint.PerformClick()
+            Assert.Equal(2, CType(L.PrintDocument1.PrintController, Printing.PreviewPrintController).GetPreviewPageInfo().Length)
 
-        ' Concentration: the same series in mg/l (x 1.23, initial value 123 mg/l).
-        Simulation(L, 2)
-        Assert.Equal("EC(50) = 23.095 mg/l", L.lblErgebnis_2.Text)
-        Assert.Equal(5.12, Ergebnis(L, "EC_20"), 3)
-        Assert.Equal(18.777, Ergebnis(L, "EC_50_Pro"), 3)
-        Haupt.Close()
-        Pump()
+            ' Concentration: the same series in mg/l (x 1.23, initial value 123 mg/l).
+            Simulation(L, 2)
+            Assert.Equal("EC(50) = 23.095 mg/l", L.lblErgebnis_2.Text)
+            Assert.Equal(5.12, Ergebnis(L, "EC_20"), 3)
+            ' In % of the initial value (the concentrations are rounded to 4 places, so not quite 18.777).
+            Assert.Equal(18.776, Ergebnis(L, "EC_50_Pro"), 3)
+        Finally
+            Haupt.Close()
+            Pump()
+        End Try
     End Sub
 
     ''' <summary>
@@ -85,64 +102,64 @@ Public Class LumiTests
     Public Sub AtpSeriesNeedsControlsAndGivesTheHandWorkedEC50WithTheOutlierDropped()
         NewDataFolder()
         Dim Haupt = StartMain()
-        Dim L = OpenWindow(Haupt)
-        Simulation(L, 1)
-        Assert.Contains(Dialogs, Function(d) d.Contains("Es gibt keine Werte für T = 0."))
-        Assert.Equal(String.Empty, L.lblErgebnis_2.Text)
+        Try
+            Dim L = OpenWindow(Haupt)
+            Simulation(L, 1)
+            Assert.Contains(Dialogs, Function(d) d.Contains(Haupt._lang.GetLangVal("frmLumi", "NoZeroValues")))
+            Assert.Equal(String.Empty, L.lblErgebnis_2.Text)
 
-        ' A click into the status column marks a control.
-        Dim Klick As Reflection.MethodInfo = GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        For Zeile As Integer = 0 To 3
-            Klick.Invoke(L.Grid1, New Object() {New DataGridViewCellEventArgs(2, Zeile)})
-        Next
-        L.cmdBerechnen.PerformClick()
-        Pump(100)
-        Assert.Equal(0.8506, Ergebnis(L, "K_Faktor_30"), 4)
-        Dim Status = Spalte(L, SelmeVo.My.Resources.Status)
-        Assert.Equal({"NUL", "NUL", "NUL", "NUL", "-", "#", "D"}, Status.Take(7))
-        Assert.Equal({"0.8219", "0.0035", "5.793"}, {Spalte(L, SelmeVo.My.Resources.Gamma_30)(0), Spalte(L, SelmeVo.My.Resources.Gamma_30)(4), Spalte(L, SelmeVo.My.Resources.Inhibition_30)(5)})
-        Assert.Equal({"NUL 1", "S 1"}, {Spalte(L, SelmeVo.My.Resources.Sample)(0), Spalte(L, SelmeVo.My.Resources.Sample)(4)})
-        Assert.Equal("False", Spalte(L, SelmeVo.My.Resources.Deleted)(6))
-        Assert.Equal("LOG C = 1.226 x LOG G + 1.304", L.lblErgebnis_1.Text)
-        Assert.Equal("EC(50) = 20.125 %", L.lblErgebnis_2.Text)
-        Assert.Equal(3.676, Ergebnis(L, "EC_20"), 3)
-        Assert.Equal(14, L.N2)
-        Haupt.Close()
-        Pump()
+            Kontrollen(L, 4)
+            L.cmdBerechnen.PerformClick()
+            Assert.Equal(0.8506, Ergebnis(L, "K_Faktor_30"), 4)
+            Assert.Equal({"NUL", "NUL", "NUL", "NUL", "-", "#", "D"}, Spalte(L, SelmeVo.My.Resources.Status).Take(7))
+            Assert.Equal({"NUL 1", "S 1"}, {Spalte(L, SelmeVo.My.Resources.Sample)(0), Spalte(L, SelmeVo.My.Resources.Sample)(4)})
+            Assert.Equal({"0.8219", "0.0035"}, {Spalte(L, SelmeVo.My.Resources.Gamma_30)(0), Spalte(L, SelmeVo.My.Resources.Gamma_30)(4)})
+            Assert.Equal("5.793", Spalte(L, SelmeVo.My.Resources.Inhibition_30)(5))
+            Assert.Equal("False", Spalte(L, SelmeVo.My.Resources.Deleted)(6))
+            Assert.Equal("LOG C = 1.226 x LOG G + 1.304", L.lblErgebnis_1.Text)
+            Assert.Equal("EC(50) = 20.125 %", L.lblErgebnis_2.Text)
+            Assert.Equal(3.676, Ergebnis(L, "EC_20"), 3)
+            Assert.Equal(14, L.N2)
+        Finally
+            Haupt.Close()
+            Pump()
+        End Try
     End Sub
 
     <Fact>
     Public Sub MeasurementIsSavedAsOriginalAndLoadedBackIntoAFreshWindow()
         Dim Daten As String = NewDataFolder()
         Dim Haupt = StartMain()
-        Dim L = OpenWindow(Haupt)
-        Simulation(L, 1, False)
-        Dim Klick As Reflection.MethodInfo = GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        Klick.Invoke(L.Grid1, New Object() {New DataGridViewCellEventArgs(2, 0)})
-        L.cmdBerechnen.PerformClick()
-        L.txtProbe.Text = "Abwasser Zulauf"
-        Dim Vorher = L.Grid1.Columns.Cast(Of DataGridViewColumn).Select(Function(c) String.Join(";", Spalte(L, c.Name))).ToArray()
-        Dim EC50 As String = L.lblErgebnis_2.Text
+        Try
+            Dim L = OpenWindow(Haupt)
+            Simulation(L, 1, False)
+            Kontrollen(L, 4)
+            L.txtProbe.Text = "Abwasser Zulauf"
+            L.cmdBerechnen.PerformClick()
+            Dim Vorher = Sichtbar(L)
+            Dim EC50 As String = L.lblErgebnis_2.Text
 
-        Dim Datei As String = Path.Combine(Daten, "zulauf.nc")
-        Files.Enqueue(Datei)
-        L.cmdSave.PerformClick()
-        Assert.True(File.Exists(Datei))
-        Assert.DoesNotContain("Abwasser", File.ReadAllText(Datei, Text.Encoding.GetEncoding(1252)))
-        L.Close()
-        Pump()
+            Dim Datei As String = Path.Combine(Daten, "zulauf.nc")
+            Files.Enqueue(Datei)
+            L.cmdSave.PerformClick()
+            Assert.True(File.Exists(Datei))
+            Assert.DoesNotContain("Abwasser", File.ReadAllText(Datei, Text.Encoding.GetEncoding(1252)))
+            L.Close()
+            Pump()
 
-        L = OpenWindow(Haupt)
-        Files.Enqueue(Datei)
-        L.cmdLoad.PerformClick()
-        Pump(100)
-        Assert.Equal(1, L.lstVerfahren.SelectedIndex)
-        Assert.Equal({"Abwasser Zulauf", "456789"}, {L.txtProbe.Text, L.txtLOT.Text})
-        Assert.Equal(Vorher, L.Grid1.Columns.Cast(Of DataGridViewColumn).Select(Function(c) String.Join(";", Spalte(L, c.Name))).ToArray())
-        L.cmdBerechnen.PerformClick()
-        Assert.Equal(EC50, L.lblErgebnis_2.Text)
-        Haupt.Close()
-        Pump()
+            ' A new window has 10 rows and the first method; the file brings its own.
+            L = OpenWindow(Haupt)
+            Files.Enqueue(Datei)
+            L.cmdLoad.PerformClick()
+            Pump(100)
+            Assert.Equal({"1", "20", "Abwasser Zulauf", "456789"}, {L.lstVerfahren.SelectedIndex.ToString, L.lstAnzahl.Text, L.txtProbe.Text, L.txtLOT.Text})
+            L.cmdBerechnen.PerformClick()
+            Assert.Equal(EC50, L.lblErgebnis_2.Text)
+            Assert.Equal(Vorher, Sichtbar(L))
+        Finally
+            Haupt.Close()
+            Pump()
+        End Try
     End Sub
 
     ''' <summary>
@@ -154,13 +171,20 @@ Public Class LumiTests
     Public Sub MemoryReadFromTheLuminometerIsSplitIntoItsSeries()
         NewDataFolder()
         Dim Geraet As Process = StartDevice("COM17", "python3", Path.Combine(RepoRoot, "stubs", "lumi", "lumi.py"), "--memory", Path.Combine(RepoRoot, "stubs", "lumi", "memory.txt"))
+        Dim Haupt As SelmeVo.frmDataexport = Nothing
         Try
-            Dim Haupt = StartMain()
+            Haupt = StartMain()
             Haupt.Last_Photometer = SelmeVo.frmDataexport.enumPhotometer.Lumi
             Haupt.Last_Com_Name = "COM17"
             Haupt.CreateNewCom()
             Dim L = OpenWindow(Haupt)
-            Handlers("frmShowLumiFinds") = Sub(f) CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+            ' The list of the series found: its rows and the columns shown; the first is taken.
+            Dim Liste As String = String.Empty
+            Handlers("frmShowLumiFinds") = Sub(f)
+                                               Dim Raster As DataGridView = CType(f.Controls.Find("Grid1", True)(0), DataGridView)
+                                               Liste = Raster.Rows.Count & " x " & Raster.Columns.Cast(Of DataGridViewColumn).Count(Function(c) c.Visible)
+                                               CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                                           End Sub
             Answers.Enqueue(DialogResult.Yes)
             ' The read runs until the user stops it.
             Dim Stopp As New Timer With {.Interval = 100}
@@ -172,7 +196,10 @@ Public Class LumiTests
             L.cmdLesen.PerformClick()
             Pump(100)
 
-            Assert.Contains(Dialogs, Function(d) d.Contains("Es wurden 47 Werte gefunden.") AndAlso d.Contains("die letzten 24 Werte importiert"))
+            ' 47 lines came; the last 24 (the BioTox series) are offered and split into 3 x 8.
+            Assert.Contains(Dialogs, Function(d) d.Contains(Haupt._lang.GetLangVal("frmLumi", "DatenGefunden").Replace("X6", "47")) AndAlso
+                                                 d.Contains(Haupt._lang.GetLangVal("frmLumi", "DieLetztenImportieren").Replace("X6", "24")))
+            Assert.Equal("2 x 5", Liste)
             Assert.Contains(Dialogs, Function(d) d.Contains("Rows = 24"))
             Assert.Equal({True, True, True}, {L.chkMin5.Checked, L.chkMin15.Checked, L.chkMin30.Checked})
             Assert.Equal(0, L.lstVerfahren.SelectedIndex)
@@ -180,9 +207,9 @@ Public Class LumiTests
             Assert.Equal({"2", "5", "10", "16", "26", "39", "55", "70"}, Spalte(L, SelmeVo.My.Resources.Inhibition_15))
             Assert.Equal({"4", "7", "12", "19", "30", "44", "60", "76"}, Spalte(L, SelmeVo.My.Resources.Inhibition_30))
             Assert.True(L.cmdLesen.Enabled)
-            Haupt.Close()
-            Pump()
         Finally
+            If Haupt IsNot Nothing Then Haupt.Close()
+            Pump()
             StopDevice(Geraet)
         End Try
     End Sub
@@ -191,32 +218,37 @@ Public Class LumiTests
     Public Sub CalculatingNeedsDilutionsInRangeASampleNameAndALot()
         NewDataFolder()
         Dim Haupt = StartMain()
-        Dim L = OpenWindow(Haupt)
-        Simulation(L, 0, False)
-        Dim Verdünnung As String = SelmeVo.My.Resources.Dilution
+        Try
+            Dim L = OpenWindow(Haupt)
+            Simulation(L, 0, False)
+            Dim Verdünnung As String = SelmeVo.My.Resources.Dilution
+            Dim Fehlt As String = Haupt._lang.GetLangVal("frmLumi", "NoConcentrationValues")
 
-        L.Grid1.Rows(2).Cells(Verdünnung).Value = 60
-        L.cmdBerechnen.PerformClick()
-        Assert.Contains(Dialogs, Function(d) d.Contains("Es fehlen Konzentrationswerte.") AndAlso d.Contains("Row = 2"))
-        L.Grid1.Rows(2).Cells(Verdünnung).Value = DBNull.Value
-        L.cmdBerechnen.PerformClick()
-        Assert.Equal(2, Dialogs.Where(Function(d) d.Contains("Es fehlen Konzentrationswerte.") AndAlso d.Contains("Row = 2")).Count)
-        L.Grid1.Rows(2).Cells(Verdünnung).Value = 0.7813
+            ' Against the dilution 0 to 50 % are allowed; a missing value gets the same message.
+            L.Grid1.Rows(2).Cells(Verdünnung).Value = 60
+            L.cmdBerechnen.PerformClick()
+            Assert.Single(Dialogs.Where(Function(d) d.Contains(Fehlt) AndAlso d.Contains("Row = 2")))
+            L.Grid1.Rows(2).Cells(Verdünnung).Value = DBNull.Value
+            L.cmdBerechnen.PerformClick()
+            Assert.Equal(2, Dialogs.Where(Function(d) d.Contains(Fehlt) AndAlso d.Contains("Row = 2")).Count)
+            L.Grid1.Rows(2).Cells(Verdünnung).Value = 0.7813
 
-        L.txtProbe.Text = String.Empty
-        L.cmdBerechnen.PerformClick()
-        Assert.Equal(Color.Red, L.txtProbe.BackColor)
-        L.txtProbe.Text = "Probe 1"
-        L.txtLOT.Text = String.Empty
-        L.cmdBerechnen.PerformClick()
-        Assert.Equal(Color.Red, L.txtLOT.BackColor)
-        Assert.Equal(String.Empty, L.lblErgebnis_2.Text)
+            L.txtProbe.Text = String.Empty
+            L.cmdBerechnen.PerformClick()
+            Assert.Equal(Color.Red, L.txtProbe.BackColor)
+            L.txtProbe.Text = "Probe 1"
+            L.txtLOT.Text = String.Empty
+            L.cmdBerechnen.PerformClick()
+            Assert.Equal(Color.Red, L.txtLOT.BackColor)
+            Assert.Equal(String.Empty, L.lblErgebnis_2.Text)
 
-        L.txtLOT.Text = "LOT 7"
-        L.cmdBerechnen.PerformClick()
-        Assert.Equal(SystemColors.Window, L.txtProbe.BackColor)
-        Assert.Equal("EC(50) = 18.777 %", L.lblErgebnis_2.Text)
-        Haupt.Close()
-        Pump()
+            L.txtLOT.Text = "LOT 7"
+            L.cmdBerechnen.PerformClick()
+            Assert.Equal(SystemColors.Window, L.txtProbe.BackColor)
+            Assert.Equal("EC(50) = 18.777 %", L.lblErgebnis_2.Text)
+        Finally
+            Haupt.Close()
+            Pump()
+        End Try
     End Sub
 End Class

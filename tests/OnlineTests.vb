@@ -111,6 +111,19 @@ Public Class OnlineTests
     End Sub
 
     <Fact>
+    Public Sub APhotometerThatMayNotMeasureOnlineOpensNoOnlineWindow()
+        NewDataFolder()
+        Dim Haupt = StartMain()
+        Haupt.Last_Photometer = SelmeVo.frmDataexport.enumPhotometer.PF12
+        Haupt.mnOnline.PerformClick()
+        Haupt.btnMessen.PerformClick()
+        Pump()
+        Assert.Empty(Haupt.MdiChildren.OfType(Of SelmeVo.frmOnline))
+        Haupt.Close()
+        Pump()
+    End Sub
+
+    <Fact>
     Public Sub AnEmptyGridExportsNothingAndSaysSo()
         Dim Daten As String = NewDataFolder()
         Dim Haupt = StartMain()

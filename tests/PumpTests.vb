@@ -33,7 +33,7 @@ Public Class PumpTests
         f.numIntervall.Value = 20
         f.numLimit.Value = 3
         f.cmdSpeichern.PerformClick()
-        Assert.Contains(Dialogs, Function(d) d.Contains("Die Werte wurden in der Pumpe gespeichert."))
+        Assert.Contains(Dialogs, Function(d) d.Contains(Haupt._lang.GetLangVal("frmFP100", "Saved")))
         f.numSpuelzeit.Value = 0
         f.cmdSuchen.PerformClick()
         Assert.Equal({45D, 90D, 20D, 3D}, {f.numSpuelzeit.Value, f.numGeschwindigkeit.Value, f.numIntervall.Value, f.numLimit.Value})
@@ -53,7 +53,7 @@ Public Class PumpTests
         Dim f = OpenWindow(Haupt)
         Assert.Equal("---", f.txtPort.Text)
         Assert.False(f.cmdSpeichern.Enabled)
-        Assert.Contains(Dialogs, Function(d) d.Contains("Es wurde keine FP 100 Pumpe gefunden."))
+        Assert.Contains(Dialogs, Function(d) d.Contains(Haupt._lang.GetLangVal("frmFP100", "NoPump")))
         Haupt.Close()
         Pump()
     End Sub

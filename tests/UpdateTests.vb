@@ -20,7 +20,7 @@ Public Class UpdateTests
         Assert.Equal("ready", Server.StandardOutput.ReadLine())
     End Sub
 
-    Private Function Suchen(ByVal Daten As String) As SelmeVo.frmDataexport
+    Private Function Suchen() As SelmeVo.frmDataexport
         Dim Haupt = StartMain()
         Dialogs.Clear()
         Haupt.mnInfoUpdate.PerformClick()
@@ -34,7 +34,7 @@ Public Class UpdateTests
         StartServer("V 5.0.1")
         Answers.Enqueue(DialogResult.Yes) ' die neue Version installieren
         Answers.Enqueue(DialogResult.No)  ' das Programm jetzt nicht beenden
-        Dim Haupt = Suchen(Daten)
+        Dim Haupt = Suchen()
         Assert.Contains(Dialogs, Function(d) d.Contains("V 5.0.1" & vbCrLf & "Neu: Test" & vbCrLf & "Do you want to install the new version now?"))
         Assert.Contains(Dialogs, Function(d) d.Contains("The program must be closed for the update."))
         Assert.Equal("neu", File.ReadAllText(Path.Combine(Programmordner, Name & ".txt")))
@@ -49,9 +49,9 @@ Public Class UpdateTests
     Public Sub TheSameVersionIsLeftAlone()
         Dim Daten As String = NewDataFolder()
         StartServer("V 5.0.0")
-        Dim Haupt = Suchen(Daten)
+        Dim Haupt = Suchen()
         Assert.Equal(1, Dialogs.Count)
-        Assert.Contains("There is no newer version.", Dialogs(0))
+        Assert.Contains("You have the latest version.", Dialogs(0))
         Assert.False(File.Exists(Path.Combine(Programmordner, Name & ".txt")))
         Haupt.Close()
         Pump()
@@ -60,9 +60,9 @@ Public Class UpdateTests
     <Fact>
     Public Sub WithoutTheServerAnsweringTheErrorIsLoggedAndThereIsNoNewVersion()
         Dim Daten As String = NewDataFolder()
-        Dim Haupt = Suchen(Daten)
+        Dim Haupt = Suchen()
         Assert.Equal(1, Dialogs.Count)
-        Assert.Contains("There is no newer version.", Dialogs(0))
+        Assert.Contains("You have the latest version.", Dialogs(0))
         Assert.Contains("cls_Internet, Function GetHTMLText", File.ReadAllText(Path.Combine(Daten, "errorlog", "error.log")))
         Haupt.Close()
         Pump()

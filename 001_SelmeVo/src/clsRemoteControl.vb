@@ -915,7 +915,9 @@ Class clsRemoteControl
             If Not _Com1.IsOpen Then _Com1.Open()
             Dim d As Integer = 0
             Do
-                If _Com1.IsOpen Then
+                ' Only what is already there is read: under Mono ReadExisting without data waits for
+                ' the next character, and the loop could no longer see Break.
+                If _Com1.IsOpen AndAlso _Com1.BytesToRead > 0 Then
                     ComEingang &= _Com1.ReadExisting
                 End If
                 MyParent.ToolStripStatusLabel4.Text = ComEingang.Length.ToString(CI) & " Bytes"

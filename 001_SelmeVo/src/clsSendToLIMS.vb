@@ -541,7 +541,9 @@ Partial Friend Class clsSendToLIMS : Implements IMN_Class
                 Do
                     Application.DoEvents()
                     '   read all incoming characters received since then
-                    Rec &= LIMSCom.ReadExisting
+                    ' Only what is already there is read: under Mono ReadExisting without data waits for
+                    ' the next character, and the timeout could never end the loop.
+                    If LIMSCom.BytesToRead > 0 Then Rec &= LIMSCom.ReadExisting
 
                     '   LIS answers with a SP = 0x20 character only
                     If Rec.Length > 0 Then Exit Do
@@ -550,7 +552,7 @@ Partial Friend Class clsSendToLIMS : Implements IMN_Class
                 Loop While (System.Environment.TickCount <= StartTime + LastTime)
 
                 Application.DoEvents()
-                Rec &= LIMSCom.ReadExisting
+                If LIMSCom.BytesToRead > 0 Then Rec &= LIMSCom.ReadExisting
 
                 '   check whether we have received correct answer or
                 If Rec.Length = 0 Then

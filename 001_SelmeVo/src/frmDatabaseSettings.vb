@@ -149,10 +149,8 @@ Partial Friend Class frmDatabaseSettings
     Private Sub frmDatabaseSettings_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
         Try
 
-            ' Fixed size; MinimumSize and MaximumSize are set to it at the end of Load, so the
-            ' window cannot be resized.
-            Me.Width = 880
-            Me.Height = 610
+            ' Fixed size, the designer's as scaled to the font; MinimumSize and MaximumSize are set
+            ' to it at the end of Load, so the window cannot be resized.
 
             ' MyParent must be set through Set_My_Parent before the form loads, since Load reads
             ' all starting values from it.

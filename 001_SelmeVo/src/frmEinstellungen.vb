@@ -53,6 +53,7 @@ Friend Class frmEinstellungen
             lblPhotometer.Text = MyParent._lang.GetLangVal(My.Resources.frmEinstellungen, "lblPhotometer")
             lblPort.Text = MyParent._lang.GetLangVal(My.Resources.frmEinstellungen, "lblPort")
             cmdSuchen.Text = MyParent._lang.GetLangVal(My.Resources.frmEinstellungen, "cmdSuchen")
+            cmdDatenbank.Text = MyParent._lang.GetLangVal(My.Resources.frmEinstellungen, "cmdDatenbank")
             cmdAbbrechen.Text = MyParent._lang.GetLangVal(My.Resources.General, "Abbrechen")
             ToolTip1.SetToolTip(cmdOK, MyParent._lang.GetLangVal(My.Resources.frmEinstellungen, "ToolTip cmdOK"))
         Catch ex As Exception

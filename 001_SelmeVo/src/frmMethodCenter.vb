@@ -263,6 +263,9 @@ Partial Friend Class frmMethodCenter
                 End If
             End If
             Call _SetText()
+            ' Bound before the window had its place (Set_My_Parent): the grid may have made its
+            ' columns anew since, so only the four are shown again.
+            If ds1 IsNot Nothing Then Call PrepareLeftDataGrid()
             cmdAbbrechen.Visible = False
             ' With Is_Save set, every delete, backup, recovery and restore item needs an
             ' authenticated administrator. Without it, copying and recovering the database and
@@ -511,6 +514,8 @@ Partial Friend Class frmMethodCenter
             dv1.RowFilter = "[DELETED] = False"
             dv1.Sort = "Method_NUMBER, Method_NAME, CREATED DESC"
             DataGrid1.DataSource = dv1
+            ' A new data source brings all its columns back: show again only the four of the grid.
+            Call PrepareLeftDataGrid()
             DataGrid1.Invalidate()
             DataGrid1.Refresh()
             Return True
@@ -1726,6 +1731,7 @@ Partial Friend Class frmMethodCenter
                         r = DataGrid2.SelectedRows(i)
                         ImIndex(i) = CInt(r.Cells(0).Value)
                         Call Delete_From_PF12P(r)
+                        MyParent._Com1.RemovePF12PMethodFromList(RightPF12PMethod.Nummer)
                         SaveMessage = "frmMethodCenter : User " & MyParent._MNUser.User_Name & " deleted method " & RightPF12PMethod.Name & " from photometer"
                         MyParent._Writer.Save_Message = SaveMessage
                     Else
@@ -1745,7 +1751,7 @@ Partial Friend Class frmMethodCenter
                 End If
             Next i
             For i = 0 To ImIndex.GetUpperBound(0)
-                If ImIndex(i) > 1999 Then RemoveFromRightTable(ImIndex(i))
+                If ImIndex(i) > 1999 OrElse MyParent.Present_Photometer = frmDataexport.enumPhotometer.PF12P Then RemoveFromRightTable(ImIndex(i))
             Next
             DataGrid2.ClearSelection()
             If MyParent.Present_Photometer = frmDataexport.enumPhotometer.PF12P Then

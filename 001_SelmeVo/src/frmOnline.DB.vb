@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Export der markierten Zeilen in die Datenbank der Datenbank-Einstellungen (frmDatabaseSettings)
 ''' über clsDB, mit dem Anbieter, den Connection_Type nennt (0 SQL-Server, 1 OLE DB, 3 ODBC). Der
-''' Knopf btnDB in pnlExport ist nur bei eingeschaltetem Save_To_DB sichtbar.
+''' Knopf btnDB in pnlExport exportiert nur bei eingeschaltetem Save_To_DB.
 ''' </summary>
 Partial Friend Class frmOnline
 
@@ -16,20 +16,12 @@ Partial Friend Class frmOnline
 
     Private Sub frmOnline_Load_DB(sender As Object, e As EventArgs) Handles MyBase.Load
         pnlExport.Items.Add(btnDB)
-        btnDB.Text = MyParent._lang.GetLangVal(My.Resources.frmOnline, btnDB.Name)
-        btnDB.Visible = MyParent.Save_To_DB
-    End Sub
-
-    ''' <summary>Die Datenbank-Einstellungen können sich geändert haben, während das Fenster offen war.</summary>
-    Private Sub frmOnline_Activated_DB(sender As Object, e As EventArgs) Handles Me.Activated
-        If MyParent IsNot Nothing Then btnDB.Visible = MyParent.Save_To_DB
     End Sub
 
     Private Sub btnDB_Click(sender As Object, e As EventArgs) Handles btnDB.Click
         Try
-            If Not MyParent.Save_To_DB Then Return
             Dim Markiert As DataTable = Get_Marked_Rows()
-            If Markiert.Rows.Count = 0 Then
+            If Not MyParent.Save_To_DB OrElse Markiert.Rows.Count = 0 Then
                 ExportEnde(False, String.Empty)
                 Return
             End If

@@ -51,7 +51,7 @@ Partial Friend Class frmOnline
     Friend Sub _SetText()
         Try
             Me.Text = MyParent._lang.GetLangVal(My.Resources.frmOnline, "Me.Text")
-            For Each Knopf As ToolStripItem In New ToolStripItem() {btnMessen, btnStop, btnText, btnXML, btnExcel, btnCalc, btnAnhaengen}
+            For Each Knopf As ToolStripItem In New ToolStripItem() {btnMessen, btnStop, btnText, btnXML, btnExcel, btnCalc, btnAnhaengen, btnDB}
                 Knopf.Text = MyParent._lang.GetLangVal(My.Resources.frmOnline, Knopf.Name)
             Next
             mnExcelTabelle.Text = MyParent._lang.GetLangVal(My.Resources.frmOnline, "mnTabelle")

@@ -103,6 +103,13 @@ Friend Class frmShowLumiFinds
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Showing the form binds the table anew and makes new columns, so the settings are made again.
+    ''' </summary>
+    Private Sub Grid1_DataBindingComplete(sender As Object, e As DataGridViewBindingCompleteEventArgs) Handles Grid1.DataBindingComplete
+        SetGrid()
+    End Sub
+
     Private Sub SetGrid()
         Try
             Grid1.AllowDrop = False

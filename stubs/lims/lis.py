@@ -14,6 +14,7 @@ import os
 import select
 import socket
 import sys
+import tty
 
 
 def save(out, data):
@@ -39,6 +40,7 @@ def tcp(out, port):
 
 def serial(out, device, answer):
     fd = os.open(device, os.O_RDWR | os.O_NOCTTY)
+    tty.setraw(fd)
     print("ready", flush=True)
     record = b""
     while True:
@@ -63,7 +65,7 @@ def main():
     a.add_argument("--tcp", type=int, help="TCP port on 127.0.0.1 (0: a free one)")
     a.add_argument("--answer", action="store_true", help="serial: answer each record with a space")
     a.add_argument("device", nargs="?", help="serial: device end of the line")
-    p = a.parse_args()
+    p = a.parse_intermixed_args()
     if p.tcp is not None:
         tcp(p.out, p.tcp)
     elif p.device:
