@@ -35,10 +35,14 @@ Public Class LimsTests
         Return f
     End Function
 
-    ''' <summary>Number, sample ID and value only: "1;Probe 7;12.35", no start, end or checksum, CR LF.</summary>
+    ''' <summary>
+    ''' Number, sample ID and value only: "1;Probe 7;12.35", no start, end or checksum, CR LF; 8N1 on a
+    ''' serial line (Mono reopening a pty with parity set fails now and then with EINVAL).
+    ''' </summary>
     Private Sub PlainRecord(ByVal Haupt As SelmeVo.frmDataexport, ByVal Typ As Integer)
         With Haupt._LIMS
             .Type = Typ
+            .Parity = 2
             .FieldCount = 3
             .SepChar = 23
             .StartChar = 0
@@ -216,6 +220,9 @@ Public Class LimsTests
     ''' <summary>The stand-ins end, and lims.xml in the program folder goes, so other tests start with the defaults.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         Zusatzfenster.Dispose()
+        ' A failed test leaves the main window open: close it, so the next test starts the program afresh.
+        Dim Haupt As Form = Application.OpenForms.OfType(Of SelmeVo.frmDataexport).FirstOrDefault()
+        If Haupt IsNot Nothing Then Haupt.Close() : Pump()
         Geräte.ForEach(AddressOf StopDevice)
         For Each p As Process In Enumerable.Reverse(Prozesse)
             If Not p.HasExited Then p.Kill()

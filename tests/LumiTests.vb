@@ -182,6 +182,7 @@ Public Class LumiTests
             Dim Liste As String = String.Empty
             Handlers("frmShowLumiFinds") = Sub(f)
                                                Dim Raster As DataGridView = CType(f.Controls.Find("Grid1", True)(0), DataGridView)
+                                               Pump(100)
                                                Liste = Raster.Rows.Count & " x " & Raster.Columns.Cast(Of DataGridViewColumn).Count(Function(c) c.Visible)
                                                CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
                                            End Sub

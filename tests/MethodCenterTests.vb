@@ -4,7 +4,7 @@
 ''' </summary>
 Public Class MethodCenterTests
     ''' <summary>A port the search walks first (a /dev/ttyS number above those of the other tests), of this run only.</summary>
-    Private Shared ReadOnly Port As String = "/dev/ttyS" & (900 + Process.GetCurrentProcess().Id Mod 99).ToString(Globalization.CultureInfo.InvariantCulture)
+    Private Shared ReadOnly Port As String = "/dev/ttyS" & (99000 + Process.GetCurrentProcess().Id Mod 999).ToString(Globalization.CultureInfo.InvariantCulture)
     Private Const PF3 As SelmeVo.frmDataexport.enumPhotometer = SelmeVo.frmDataexport.enumPhotometer.PF3
     Private Const PF12P As SelmeVo.frmDataexport.enumPhotometer = SelmeVo.frmDataexport.enumPhotometer.PF12P
 
@@ -218,7 +218,6 @@ Public Class MethodCenterTests
         Dim Geraet As Process = Nothing
         Try
             Dim w = Öffnen(Haupt)
-            Console.WriteLine("DBGX " & w.cmdReload.Visible & " " & w.cmdReload.Enabled & " " & String.Join(",", IO.Ports.SerialPort.GetPortNames()))
             Assert.True(w.cmdReload.Visible AndAlso w.cmdReload.Enabled)
             Assert.False(w.cmdMethodeSpeichern.Enabled)
             Geraet = Photometer("PF3", Nitrat, Log)

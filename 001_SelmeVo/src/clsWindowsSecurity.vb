@@ -25,6 +25,8 @@ Friend Class clsWindowsSecurity
                         If Gruppe.Value = New SecurityIdentifier(WellKnownSidType.BuiltinAdministratorsSid, Nothing).Value Then Return True
                     Next
                 End If
+            Catch ex As NotImplementedException
+                ' Mono has no groups of the token; there the role below tells membership of the group root.
             Catch ex As Exception
                 WriteError("Property Is_User_In_Admin_Group", ex)
             End Try

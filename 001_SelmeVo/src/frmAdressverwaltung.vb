@@ -213,7 +213,7 @@ Friend Class frmAdressverwaltung
                 Dim dlres As DialogResult = MyFile.ShowDialog
                 If dlres = DialogResult.Cancel OrElse dlres = DialogResult.Abort Then Exit Sub
                 Filename = MyFile.FileName
-                LastImagePath = Filename.Substring(0, Filename.LastIndexOf("\", StringComparison.CurrentCulture))
+                LastImagePath = IO.Path.GetDirectoryName(Filename)
             End Using
             ' The dialog does not check that the file exists, so a typed name that does not exist
             ' ends here without a message.
@@ -365,7 +365,10 @@ Friend Class frmAdressverwaltung
             If chkRight.Checked Then
                 dr(7) = 2
             End If
-            ' Column 8 marks the row that FillLists selects on the next load.
+            ' Column 8 marks the one row that the next start and FillLists select.
+            For Each Zeile As DataRow In dt.Rows
+                Zeile(8) = False
+            Next
             dr(8) = True
             dr(9) = TrackBar1.Value
             If rbtImgLeft.Checked Then
@@ -381,6 +384,7 @@ Friend Class frmAdressverwaltung
                 dr(10) = 3
             End If
             If chkNoLogo.Checked Then MyParent.Use_Logo = False Else MyParent.Use_Logo = True
+            dr("Use_Logo") = MyParent.Use_Logo
             If IsNewRow Then dt.Rows.Add(dr)
             ' Order matters: the file is written first, then _Customer takes the form values, then
             ' the parent's preview is rebuilt from them.
@@ -848,8 +852,8 @@ Friend Class frmAdressverwaltung
                     dr(5) = String.Empty
                 End If
                 lstZ1L.Items.Add(dr(1).ToString)
-                ' If several rows carry the flag, the last one wins. The Use_Logo column of a
-                ' flagged row must hold a value, because CBool on DBNull throws and ends the fill.
+                ' If several rows carry the flag, the last one wins. Its Use_Logo column is written
+                ' with the row (SaveDataset, and the default row of the first start).
                 If CBool(dr(8)) Then
                     lstZ1L.SelectedIndex = r
                     txtZ1R.Text = dr(2).ToString

@@ -177,8 +177,7 @@ Friend Class frmAnzeige
 
                 End Using
                 ' The folder is kept as the next InitialDirectory, so "C:\r\a.txt" stores "C:\r".
-                Dim PFad_len As Integer = FileName.LastIndexOf("\")
-                MyParent.Anzeige_Save_Path = FileName.Substring(0, PFad_len)
+                MyParent.Anzeige_Save_Path = Path.GetDirectoryName(FileName)
 
                 Dim W_enc As Encoding = Encoding.GetEncoding(My.Resources.EncWindows1252)
 

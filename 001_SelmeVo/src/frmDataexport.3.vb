@@ -412,6 +412,7 @@ Partial Friend Class frmDataexport
             dtAdresse.Columns.Add("Selected", Type.GetType(My.Resources.SysBool))
             dtAdresse.Columns.Add("ImageSize", Type.GetType(My.Resources.SysInt32))
             dtAdresse.Columns.Add("ImagePosition", Type.GetType(My.Resources.SysInt32))
+            dtAdresse.Columns.Add("Use_Logo", Type.GetType(My.Resources.SysBool))
 
             ' The values of this default row mirror InitializeCustomer_1, and it is marked
             ' Selected so it is found as the first row.
@@ -427,6 +428,7 @@ Partial Friend Class frmDataexport
             newRow.Item(8) = True
             newRow.Item(9) = 100
             newRow.Item(10) = 3
+            newRow.Item(11) = True
 
             dtAdresse.Rows.Add(newRow)
 

@@ -137,12 +137,12 @@ Partial Friend Class frmDataexport
         End Get
     End Property
 
+    ''' <summary>Eine Kopie der Probenorte zum Bearbeiten; erst die Zuweisung übernimmt sie.</summary>
     Friend Property Get_Sample_Place_Table As DataTable
         Get
-            Return dsProbenorte.Tables(0)
+            Return dsProbenorte.Tables(0).Copy()
         End Get
         Set(value As DataTable)
-            If value Is dsProbenorte.Tables(0) Then Return
             dsProbenorte.Tables.Clear()
             dsProbenorte.Tables.Add(value)
         End Set
@@ -454,7 +454,7 @@ Partial Friend Class frmDataexport
 
     ''' <summary>
     ''' Anmeldung und Administratorrechte des Anwenders; ob der Datenordner auf NTFS liegt. Der
-    ''' Sicherheitsmodus kommt ins Log.
+    ''' Sicherheitsmodus kommt ins Log, Anwender und System ins Umgebungslog (LOG-Dateien, Knopf PC).
     ''' </summary>
     Private Sub CheckSecurity()
         Try
@@ -472,6 +472,16 @@ Partial Friend Class frmDataexport
             IsNTFS = False
         End Try
         _Writer.Save_Message = "   - NTFS = " & IsNTFS.ToString & ", software security = " & Is_Save.ToString
+        With _MNUser
+            _Writer.SaveText("Program : " & _Version.ProductVersion & ", runtime " & Environment.Version.ToString & vbNewLine &
+                             "OS : " & .Os & vbNewLine & "User : " & .Domain_Name & "\" & .User_Name & vbNewLine &
+                             "Computer : " & .Computer_Name & ", processors : " & .Processor_Count.ToString(CultureInfo.InvariantCulture) & vbNewLine &
+                             "Working set : " & .Working_Set.ToString(CultureInfo.InvariantCulture) & vbNewLine &
+                             "Current directory : " & .Current_Directory & vbNewLine & "System directory : " & .System_Directory & vbNewLine &
+                             "Data path : " & Data_Path & ", NTFS = " & IsNTFS.ToString & vbNewLine &
+                             "Interactive : " & .UserInteractive.ToString & ", authenticated : " & .Is_Authenticated.ToString & ", administrator : " & .Is_Administrator.ToString & vbNewLine,
+                             _Writer.Environment_Log_Path, FileMode.Create, Nothing)
+        End With
     End Sub
 
     Private Sub SetCulture()

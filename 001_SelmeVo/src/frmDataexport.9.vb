@@ -6,12 +6,13 @@ Partial Friend Class frmDataexport
 
 #Region "Menüs und Werkzeugleiste"
 
-    ''' <summary>Zeigt ein Kindfenster; ein neues wird angelegt, wenn es noch keines gibt oder es geschlossen wurde.</summary>
+    ''' <summary>
+    ''' Zeigt ein Kindfenster; ein neues wird angelegt, wenn es noch keines gibt oder es geschlossen wurde.
+    ''' Auch ein schon beim Start angelegtes (Anzeigefenster) wird Kind des Hauptfensters.
+    ''' </summary>
     Private Function ShowChild(Of T As Form)(ByRef Fenster As T, ByVal Anlegen As Func(Of T)) As T
-        If Fenster Is Nothing OrElse Fenster.IsDisposed Then
-            Fenster = Anlegen()
-            Fenster.MdiParent = Me
-        End If
+        If Fenster Is Nothing OrElse Fenster.IsDisposed Then Fenster = Anlegen()
+        If Fenster.MdiParent IsNot Me Then Fenster.MdiParent = Me
         Fenster.Show()
         Fenster.BringToFront()
         Return Fenster
@@ -69,17 +70,24 @@ Partial Friend Class frmDataexport
     Private Sub btnInternet_Click(sender As Object, e As EventArgs) Handles btnInternet.Click
         Try
             Dim NW_Status As String = String.Empty
-            If Is_Internet_Connected(NW_Status) Then Process.Start("http://www.vendor.example")
+            ' Mono (ab 6.6) gibt eine URL nicht mehr an den Browser weiter: unter Unix öffnet sie xdg-open.
+            If Is_Internet_Connected(NW_Status) Then
+                If Environment.OSVersion.Platform = PlatformID.Unix Then Process.Start("xdg-open", "http://www.vendor.example") Else Process.Start("http://www.vendor.example")
+            End If
             _Writer.Save_Message = " --- try open www.vendor.example, network status = " & NW_Status
         Catch ex As Exception
             WriteError("Sub btnInternet_Click", ex)
         End Try
     End Sub
 
-    ''' <summary>Die Methoden der Kunden gehören zum Method Center und erscheinen mit ihm.</summary>
+    ''' <summary>
+    ''' Die Methoden der Kunden gehören zum Method Center und erscheinen mit ihm. Probenorte gibt es wie
+    ''' beim Lesen der Einstellungen für das eingestellte Photometer, außer D500 und Lumi.
+    ''' </summary>
     Private Sub mnSystem_DropDownOpening(sender As Object, e As EventArgs) Handles mnSystem.DropDownOpening
         mnExportMethods.Visible = mnMethodCenter.Visible
         mnImportMethods.Visible = mnMethodCenter.Visible
+        mnProbeorte.Enabled = Last_Photometer <> enumPhotometer.D500 AndAlso Last_Photometer <> enumPhotometer.Lumi
     End Sub
 
     Private Sub mnLIMS_Click(sender As Object, e As EventArgs) Handles mnLIMS.Click
@@ -166,7 +174,8 @@ Partial Friend Class frmDataexport
                 sb.AppendLine("App is elevated : " & sec.Is_Process_Elevated.ToString)
                 sb.AppendLine("Process Integrity Level : " & sec.Get_Process_Integrity_Level)
             End Using
-            ShowAnzeige(sb.ToString)
+            ' Zeilenenden wie in den übrigen Texten des Programms (der Druck teilt bei CR).
+            ShowAnzeige(sb.ToString.Replace(Environment.NewLine, vbCrLf))
         Catch ex As Exception
             WriteError("Sub mnRechte_Click", ex)
         End Try

@@ -46,11 +46,7 @@ def serial(out, device, answer):
     while True:
         readable, _, _ = select.select([fd], [], [], 0.2)
         if readable:
-            try:
-                record += os.read(fd, 4096)
-            except OSError:
-                # The program has closed its end of the line; wait until it opens it again.
-                select.select([], [], [], 0.05)
+            record += os.read(fd, 4096)
             continue
         if record:
             save(out, record)
