@@ -15,7 +15,7 @@ Public Class PhotometerTests
     ''' number, as the search tries the highest first.
     ''' </summary>
     Private Shared Function SuchPort() As String
-        Return "/dev/ttyS" & (9000 + Process.GetCurrentProcess().Id Mod 1000).ToString(Globalization.CultureInfo.InvariantCulture)
+        Return "/dev/ttyS" & (990000 + Process.GetCurrentProcess().Id Mod 10000).ToString(Globalization.CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>The memory text as the device keeps it (Windows code page) in a file beside the data folder.</summary>

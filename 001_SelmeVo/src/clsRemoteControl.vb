@@ -515,7 +515,7 @@ Class clsRemoteControl
                         Dim Abbruch As Boolean
                         Do
                             If _Com1.IsOpen Then
-                                Eingang &= _Com1.ReadExisting
+                                Eingang &= If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                             End If
                             Abbruch = Environment.TickCount > timeout + 2000 OrElse Eingang.Length > Ende
                         Loop Until Abbruch
@@ -817,7 +817,7 @@ Class clsRemoteControl
                 Eingang = String.Empty
                 Sleep(MyParent._Photometer.Wartezeit)
                 If _Com1.IsOpen Then
-                    Eingang = _Com1.ReadExisting
+                    Eingang = If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                 End If
                 ComEingang &= Eingang
                 MyParent.ToolStripStatusLabel4.Text = ComEingang.Length.ToString(CI) & " Bytes"
@@ -825,7 +825,7 @@ Class clsRemoteControl
                 Eingang = String.Empty
                 Sleep(MyParent._Photometer.Wartezeit)
                 If _Com1.IsOpen Then
-                    Eingang = _Com1.ReadExisting
+                    Eingang = If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                 End If
                 ComEingang &= Eingang
                 MyParent.ToolStripStatusLabel4.Text = ComEingang.Length.ToString(CI) & " Bytes"
@@ -833,7 +833,7 @@ Class clsRemoteControl
                 If Eingang = String.Empty Then
                     Sleep(MyParent._Photometer.Wartezeit + 2)
                     If _Com1.IsOpen Then
-                        Eingang = _Com1.ReadExisting
+                        Eingang = If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                     End If
                     ComEingang &= Eingang
                     MyParent.ToolStripStatusLabel4.Text = ComEingang.Length.ToString(CI) & " Bytes"
@@ -850,18 +850,18 @@ Class clsRemoteControl
                 If Eingang = String.Empty Then
                     If ComEingang.Length > 0 Then
                         If ComEingang.Substring(ComEingang.Length - 1, 1) <> vbLf Then
-                            If _Com1.IsOpen Then Eingang = _Com1.ReadExisting
+                            If _Com1.IsOpen Then Eingang = If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                             ComEingang &= Eingang
                         End If
                     Else
-                        If _Com1.IsOpen Then Eingang = _Com1.ReadExisting
+                        If _Com1.IsOpen Then Eingang = If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                         ComEingang &= Eingang
                     End If
                 End If
                 If Eingang = String.Empty Then
                     Sleep(MyParent._Photometer.Wartezeit + 2)
                     If _Com1.IsOpen Then
-                        Eingang = _Com1.ReadExisting
+                        Eingang = If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                     End If
                     ComEingang &= Eingang
                     MyParent.ToolStripStatusLabel4.Text = ComEingang.Length.ToString(CI) & " Bytes"
@@ -878,7 +878,7 @@ Class clsRemoteControl
                 If Eingang = String.Empty Then
                     Sleep(0.5)
                     If _Com1.IsOpen Then
-                        Eingang = _Com1.ReadExisting
+                        Eingang = If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                     End If
                     ComEingang &= Eingang
                 End If
@@ -918,7 +918,7 @@ Class clsRemoteControl
                 ' Only what is already there is read: under Mono ReadExisting without data waits for
                 ' the next character, and the loop could no longer see Break.
                 If _Com1.IsOpen AndAlso _Com1.BytesToRead > 0 Then
-                    ComEingang &= _Com1.ReadExisting
+                    ComEingang &= If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                 End If
                 MyParent.ToolStripStatusLabel4.Text = ComEingang.Length.ToString(CI) & " Bytes"
                 MyParent.StatusStrip1.Refresh()
@@ -1507,7 +1507,7 @@ Class clsRemoteControl
                 Com1.Write(PhotometerCommand)
                 Sleep(0.05)
                 If _Com1.IsOpen Then
-                    Eingang = _Com1.ReadExisting
+                    Eingang = If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                 End If
                 ComEingang &= Eingang
             End If
@@ -1516,7 +1516,7 @@ Class clsRemoteControl
             Do Until CheckComEingang() = True
                 Sleep(MyParent._Photometer.Wartezeit)
                 If _Com1.IsOpen Then
-                    Eingang = _Com1.ReadExisting
+                    Eingang = If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                 End If
                 ComEingang &= Eingang
                 MyParent.ToolStripStatusLabel4.Text = ComEingang.Length.ToString(CI) & " Bytes"
@@ -1524,7 +1524,7 @@ Class clsRemoteControl
                 System.Windows.Forms.Application.DoEvents()
                 Sleep(MyParent._Photometer.Wartezeit)
                 If _Com1.IsOpen Then
-                    Eingang = _Com1.ReadExisting
+                    Eingang = If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                 End If
                 ComEingang &= Eingang
                 MyParent.ToolStripStatusLabel4.Text = ComEingang.Length.ToString(CI) & " Bytes"
@@ -1550,10 +1550,10 @@ Class clsRemoteControl
             Dim s$ = ComEingang.Substring(ComEingang.Length - 1, 1)
             If s = ETX Then
                 Sleep(0.15)
-                Dim n$ = _Com1.ReadExisting
+                Dim n$ = If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                 If n.Length > 0 Then
                     Sleep(0.15)
-                    n &= _Com1.ReadExisting
+                    n &= If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                     ComEingang &= n
                     s = n.Substring(n.Length - 1, 1)
                     If s = ETX Then Return True

@@ -670,7 +670,7 @@ Partial Friend Class frmStatistik
     Private Sub Timer1_Tick(sender As System.Object, e As System.EventArgs) Handles Timer1.Tick
         ' Serielle Port Kommunikation
         If MyParent._Com1.Com1.IsOpen Then
-            Eingang = MyParent._Com1.Com1.ReadExisting()
+            Eingang = If(MyParent._Com1.Com1.BytesToRead > 0, MyParent._Com1.Com1.ReadExisting, String.Empty)
             If Eingang <> String.Empty Then
                 ReadOnline()
             End If
@@ -683,12 +683,12 @@ Partial Friend Class frmStatistik
             ' is being put together. It is switched back on only when the reads get through.
             Timer1.Enabled = False
             clsRemoteControl.Sleep(0.1)
-            Eingang = Eingang & MyParent._Com1.Com1.ReadExisting
+            Eingang = Eingang & If(MyParent._Com1.Com1.BytesToRead > 0, MyParent._Com1.Com1.ReadExisting, String.Empty)
             ' CChar(vbCrLf) keeps only the first character, so this looks for a carriage return
             ' alone. If none has arrived yet, one more read is appended after 0.05 s.
             If Eingang.IndexOf(CChar(vbCrLf)) = -1 Then
                 clsRemoteControl.Sleep(0.05)
-                Eingang = Eingang & MyParent._Com1.Com1.ReadExisting
+                Eingang = Eingang & If(MyParent._Com1.Com1.BytesToRead > 0, MyParent._Com1.Com1.ReadExisting, String.Empty)
             End If
             Timer1.Enabled = True
         Catch ex As Exception
@@ -799,7 +799,7 @@ Partial Friend Class frmStatistik
             Call SaveXMLMethod(SL)
 
             ' The folder is remembered only after SaveXMLMethod has returned.
-            Dim lastbs As Integer = SL.LastIndexOf("\")
+            Dim lastbs As Integer = SL.LastIndexOfAny({"\"c, "/"c})
             MyParent.Statistik_Save_Path = SL.Substring(0, lastbs)
         Catch ex As Exception
             WriteError("Sub cmdSaveToFile_Click", ex)

@@ -57,7 +57,7 @@ Partial Friend Class frmStatistik
             lstReg.SelectedIndex = 0
             If IO.File.Exists(FN) Then Call OpenXMLMethod(FN)
             ' The folder part is kept as the start folder for the next dialog.
-            Dim Index As Integer = FN.LastIndexOf("\", StringComparison.CurrentCulture)
+            Dim Index As Integer = FN.LastIndexOfAny({"\"c, "/"c})
             MyParent.Statistik_Open_Path = FN.Substring(0, Index)
             cmdMessen.Enabled = False
         Catch ex As Exception
