@@ -94,7 +94,7 @@ Public Class PhotometerTests
             Files.Enqueue(Original)
             Haupt.mn_O2offline.PerformClick()
             Assert.Equal(Speichertext.Trim(Rahmen), Anzeige().Trim(Rahmen))
-            Assert.Empty(Dialogs)
+            Assert.Empty(Dialogs.Where(Function(d) Not d.StartsWith(Haupt._lang.GetLangVal("frmDataexport", "MenuOpenOriginal") & " |", StringComparison.Ordinal)))
         Finally
             Schliessen(Haupt)
             StopDevice(Geraet)

@@ -169,7 +169,8 @@ Public Class SystemWindowsTests
 
         Haupt = StartMain()
         Dim g = Fenster(Of SelmeVo.frmGUID)(Haupt, Haupt.mnGUID)
-        Assert.Equal(1, g.DataGrid2.Rows.Count)
+        ' The print and the copy each registered their document.
+        Assert.Equal(2, g.DataGrid2.Rows.Count)
         g.txtGUID.Text = Id.ToUpperInvariant
         g.cmdOK.PerformClick()
         Assert.Empty(g.DataGrid2.SelectedRows.Cast(Of DataGridViewRow).Where(Function(r) r.Cells(6).Value.ToString = Id))

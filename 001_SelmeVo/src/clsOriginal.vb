@@ -431,7 +431,8 @@ Friend Class clsOriginal
                             Meldung &= MyParent._lang.GetLangVal("clsOriginal", "IsSave")
                             MyParent.My_Error(Meldung)
                             Dim Origin_Rev As String = MyParent.Quanrantine_Path
-                            Dim lastcharacter As Integer = OFile.LastIndexOf("\", StringComparison.Ordinal)
+                            If Not IO.Directory.Exists(Origin_Rev) Then IO.Directory.CreateDirectory(Origin_Rev)
+                            Dim lastcharacter As Integer = OFile.LastIndexOfAny(New Char() {"\"c, "/"c})
                             Dim FileName As String = OFile.Substring(lastcharacter + 1)
                             ' File.Copy without overwrite throws if a file of that name is already
                             ' in quarantine. The outer Catch then reports OpenErr and sets Fehler.

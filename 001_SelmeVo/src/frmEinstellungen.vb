@@ -94,6 +94,7 @@ Friend Class frmEinstellungen
             Dim Modell As frmDataexport.enumPhotometer = CType(lstPhotometer.SelectedItem, frmDataexport.enumPhotometer)
             If MyParent.Last_Photometer <> Modell Then MyParent.Last_Photometer = Modell
             MyParent.Last_Com_Name = cboPort.Text.Trim
+            MyParent.ToolStripStatusLabel1.Text = MyParent._Photometer.Text
             MyParent.ToolStripStatusLabel5.Text = MyParent.Last_Com_Name
             MyParent._Writer.Save_Message = "   - settings: photometer " & Modell.ToString & ", port " & MyParent.Last_Com_Name
             Me.Close()

@@ -99,7 +99,8 @@ Friend Class frmInfo
         Try
             Dim NW_Status As String = String.Empty
             If MyParent.Is_Internet_Connected(NW_Status) Then
-                System.Diagnostics.Process.Start("http://www.vendor.example")
+                ' Mono (from 6.6) hands a URL to no browser: under Unix xdg-open opens it.
+                If Environment.OSVersion.Platform = PlatformID.Unix Then System.Diagnostics.Process.Start("xdg-open", "http://www.vendor.example") Else System.Diagnostics.Process.Start("http://www.vendor.example")
             End If
             ' This is logged whether or not the browser was opened, so the log keeps the network
             ' status for both cases.
