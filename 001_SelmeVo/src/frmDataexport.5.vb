@@ -123,7 +123,7 @@ Partial Friend Class frmDataexport
                                         MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Exit Sub
                 Else
-                    GraphicSavePfad = FileName.Substring(0, FileName.LastIndexOf("\", StringComparison.CurrentCulture))
+                    GraphicSavePfad = FileName.Substring(0, FileName.LastIndexOfAny({"\"c, "/"c}))
                 End If
             End Using
 
