@@ -917,7 +917,7 @@ Class clsRemoteControl
             Do
                 ' Only what is already there is read: under Mono ReadExisting without data waits for
                 ' the next character, and the loop could no longer see Break.
-                If _Com1.IsOpen AndAlso _Com1.BytesToRead > 0 Then
+                If _Com1.IsOpen Then
                     ComEingang &= If(_Com1.BytesToRead > 0, _Com1.ReadExisting, String.Empty)
                 End If
                 MyParent.ToolStripStatusLabel4.Text = ComEingang.Length.ToString(CI) & " Bytes"

@@ -678,6 +678,8 @@ Partial Friend Class frmDataexport
             Else
                 Last_Photometer = Eingestellt
             End If
+            ' The settings window shows what the search left, so its OK keeps the port found.
+            _EinstellungenFenster.ZeigeEinstellungen()
         Catch ex As Exception
             WriteError("Sub LookForPhotometer, Caller = " & Caller, ex)
         End Try

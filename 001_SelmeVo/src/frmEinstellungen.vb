@@ -62,7 +62,7 @@ Friend Class frmEinstellungen
     End Sub
 
     ''' <summary>Zeigt das eingestellte Photometer und die Schnittstelle; zur Wahl stehen die Schnittstellen, die die Suche kennt.</summary>
-    Private Sub ZeigeEinstellungen()
+    Friend Sub ZeigeEinstellungen()
         lstPhotometer.SelectedItem = MyParent.Last_Photometer
         cboPort.Items.Clear()
         Dim Ports() As String = MyParent._Com1.GetFriendlyNames()
@@ -80,7 +80,6 @@ Friend Class frmEinstellungen
             Else
                 lblCheck2.Text = MyParent._lang.GetLangVal(My.Resources.frmEinstellungen, "NotFound")
             End If
-            ZeigeEinstellungen()
         Catch ex As Exception
             WriteError("Sub cmdSuchen_Click", ex)
         Finally
@@ -94,6 +93,8 @@ Friend Class frmEinstellungen
             Dim Modell As frmDataexport.enumPhotometer = CType(lstPhotometer.SelectedItem, frmDataexport.enumPhotometer)
             If MyParent.Last_Photometer <> Modell Then MyParent.Last_Photometer = Modell
             MyParent.Last_Com_Name = cboPort.Text.Trim
+            ' A new port object takes the chosen model and port at once, not only after a restart.
+            MyParent.CreateNewCom()
             MyParent.ToolStripStatusLabel1.Text = MyParent._Photometer.Text
             MyParent.ToolStripStatusLabel5.Text = MyParent.Last_Com_Name
             MyParent._Writer.Save_Message = "   - settings: photometer " & Modell.ToString & ", port " & MyParent.Last_Com_Name
