@@ -21,6 +21,15 @@ Partial Friend Class frmDataexport
     ''' <param name="e">The <see cref="EventArgs" /> instance containing the event data.</param>
     Private Sub mnSaveGraphic_Click(sender As Object, e As EventArgs) _
         Handles mnSaveGraphic.Click
+        Dim bmp As Bitmap = GetGraphic()
+        If bmp Is Nothing Then Exit Sub
+        SaveBitmap(bmp)
+    End Sub
+
+    ''' <summary>
+    ''' The graphic of the open calibration window, else of the open BioTox window; Nothing if none.
+    ''' </summary>
+    Private Function GetGraphic() As Bitmap
         Dim bmp As Bitmap = Nothing
         If CheckOpenWindow(NameOf(frmStatistik)) > -99 Then
             If StatistikFenster.Picture1.Image IsNot Nothing Then
@@ -32,9 +41,8 @@ Partial Friend Class frmDataexport
                 bmp = CType(LumiFenster.Picture1.Image, Bitmap)
             End If
         End If
-        If bmp Is Nothing Then Exit Sub
-        SaveBitmap(bmp)
-    End Sub
+        Return bmp
+    End Function
 
     ''' <summary>
     ''' Handles the Click event of the mnCopyWindow control.

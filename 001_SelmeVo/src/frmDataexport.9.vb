@@ -220,13 +220,7 @@ Partial Friend Class frmDataexport
     End Sub
 
     Private Sub mnCopyGraphic_Click(sender As Object, e As EventArgs) Handles mnCopyGraphic.Click
-        Dim bmp As Bitmap = Nothing
-        If CheckOpenWindow(NameOf(frmStatistik)) > -99 Then
-            If StatistikFenster.Picture1.Image IsNot Nothing Then bmp = CType(StatistikFenster.Picture1.Image, Bitmap)
-        End If
-        If CheckOpenWindow(NameOf(cmdNeu)) > -99 AndAlso bmp Is Nothing Then
-            If LumiFenster.Picture1.Image IsNot Nothing Then bmp = CType(LumiFenster.Picture1.Image, Bitmap)
-        End If
+        Dim bmp As Bitmap = GetGraphic()
         If bmp Is Nothing Then Exit Sub
         Clipboard.SetImage(bmp)
     End Sub

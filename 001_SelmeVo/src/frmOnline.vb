@@ -240,36 +240,30 @@ Partial Friend Class frmOnline
                         lstWellenlänge.Items.Add(MyParent.GetPhotometerWavelength(i, False).Trim)
                     Next
                 Else
-                    For i As Integer = 0 To 2
-                        lstWellenlänge.Items.Add(MyParent.GetPhotometerWavelength(i, True).Trim)
+                    For Each LED As Integer In {1, 2, 4}
+                        lstWellenlänge.Items.Add(MyParent.GetPhotometerWavelength(LED, True).Trim)
                     Next
                 End If
                 lstWellenlänge.SelectedIndex = 0
                 lstWellenlänge.Visible = True
             End If
             Dim Index As Integer = lstWellenlänge.SelectedIndex
-            Select Case MyParent.My_Warn_Question_YesNoCancel(MyParent._lang.GetLangVal(My.Resources.frmDataexport, "MessageBox NullKuvette"))
-                Case 2, 7
-                    Return String.Empty
-            End Select
-            MyParent.StartMeasurement()
-            Dim Null As Integer = If(IstPF12P, MyParent._Com1.MeasurePF12P(Index), MyParent._Com1.MeasurePF3(Index))
-            MyParent.EndMeasurement()
-            If Null = 0 Then
-                MyParent.My_Error(MyParent._lang.GetLangVal(My.Resources.frmDataexport, "NoData"))
-                Return String.Empty
-            End If
-            Select Case MyParent.My_Warn_Question_YesNoCancel(MyParent._lang.GetLangVal(My.Resources.frmOnline, "InsertSample"))
-                Case 2, 7
-                    Return String.Empty
-            End Select
-            MyParent.StartMeasurement()
-            Dim Probe As Integer = If(IstPF12P, MyParent._Com1.MeasurePF12P(Index), MyParent._Com1.MeasurePF3(Index))
-            MyParent.EndMeasurement()
-            If Probe = 0 Then
-                MyParent.My_Error(MyParent._lang.GetLangVal(My.Resources.frmDataexport, "NoData"))
-                Return String.Empty
-            End If
+            ' Asks for the cuvette, measures it and returns the reading; 0 when cancelled or nothing came.
+            Dim Messe = Function(Frage As String) As Integer
+                            Select Case MyParent.My_Warn_Question_YesNoCancel(Frage)
+                                Case 2, 7
+                                    Return 0
+                            End Select
+                            MyParent.StartMeasurement()
+                            Dim Wert As Integer = If(IstPF12P, MyParent._Com1.MeasurePF12P(Index), MyParent._Com1.MeasurePF3(Index))
+                            MyParent.EndMeasurement()
+                            If Wert = 0 Then MyParent.My_Error(MyParent._lang.GetLangVal(My.Resources.frmDataexport, "NoData"))
+                            Return Wert
+                        End Function
+            Dim Null As Integer = Messe(MyParent._lang.GetLangVal(My.Resources.frmDataexport, "MessageBox NullKuvette"))
+            If Null = 0 Then Return String.Empty
+            Dim Probe As Integer = Messe(MyParent._lang.GetLangVal(My.Resources.frmOnline, "InsertSample"))
+            If Probe = 0 Then Return String.Empty
             Dim Extinktion As Double = Math.Round(Math.Log10(Null / Probe), 3)
             Dim Nummer As String = (dt.Rows.Count + 1).ToString(CI)
             Return String.Join(MyParent._Photometer.Separator, New String() {Nummer, lstWellenlänge.Text & " nm", String.Empty, MyParent.Get_Date_String, MyParent.Get_Time_String,
