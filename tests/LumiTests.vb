@@ -215,6 +215,39 @@ Public Class LumiTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' With the Lumi-10 the online window holds the 13 columns of its memory; an online original of
+    ''' stubs/lumi/memory.txt restored there goes into BioTox through the window's BioTox button.
+    ''' </summary>
+    <Fact>
+    Public Sub RowsOfTheOnlineWindowAreImportedIntoBioTox()
+        NewDataFolder()
+        Dim Haupt = StartMain()
+        Try
+            Haupt.Last_Photometer = SelmeVo.frmDataexport.enumPhotometer.Lumi
+            Dim Originalordner As String = Directory.CreateDirectory(Haupt.Original_Save_Path).FullName
+            Dim Vorher() As String = Directory.GetFiles(Originalordner, "online_*.nc")
+            ' The memory as the device sends it, each line ended by CR LF.
+            Haupt.SaveOriginal(File.ReadAllText(Path.Combine(RepoRoot, "stubs", "lumi", "memory.txt")).Replace(vbLf, vbCrLf), SelmeVo.frmDataexport.enumOriginalType.Online)
+            Files.Enqueue(Directory.GetFiles(Originalordner, "online_*.nc").Except(Vorher).Single())
+            Haupt.mn_O2online.PerformClick()
+            Pump()
+            Dim w = Haupt.MdiChildren.OfType(Of SelmeVo.frmOnline).Single()
+            Assert.Equal(13, w.Get_Table.Columns.Count)
+            Assert.True(w.btnBioTox.Visible)
+            Handlers("frmShowLumiFinds") = Sub(f) CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+            Answers.Enqueue(DialogResult.Yes)
+            w.btnBioTox.PerformClick()
+            Pump(100)
+
+            Dim L = Haupt.MdiChildren.OfType(Of SelmeVo.cmdNeu).Single()
+            Assert.Equal({"4", "7", "12", "19", "30", "44", "60", "76"}, Spalte(L, SelmeVo.My.Resources.Inhibition_30))
+        Finally
+            Haupt.Close()
+            Pump()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub CalculatingNeedsDilutionsInRangeASampleNameAndALot()
         NewDataFolder()

@@ -122,8 +122,12 @@ Partial Friend Class frmDataexport
     End Sub
 
     Private Sub mnBioTox_Click(sender As Object, e As EventArgs) Handles mnBioTox.Click
-        ShowChild(LumiFenster, Function() New cmdNeu With {.Set_My_Parent = Me})
+        ShowBioTox()
     End Sub
+
+    Friend Function ShowBioTox() As cmdNeu
+        Return ShowChild(LumiFenster, Function() New cmdNeu With {.Set_My_Parent = Me})
+    End Function
 
     Private Sub mnMethodCenter_Click(sender As Object, e As EventArgs) Handles mnMethodCenter.Click
         _IsCustomerMode = -1

@@ -34,6 +34,7 @@ Partial Class frmOnline
         Me.mnCalcTabelle = New System.Windows.Forms.ToolStripMenuItem()
         Me.mnCalcDatensatz = New System.Windows.Forms.ToolStripMenuItem()
         Me.btnAnhaengen = New System.Windows.Forms.ToolStripButton()
+        Me.btnBioTox = New System.Windows.Forms.ToolStripButton()
         Me.DataGrid = New System.Windows.Forms.DataGridView()
         Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
         Me.ToolStrip1.SuspendLayout()
@@ -65,7 +66,7 @@ Partial Class frmOnline
         '
         'pnlExport
         '
-        Me.pnlExport.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.btnText, Me.btnXML, Me.btnExcel, Me.btnCalc, Me.btnAnhaengen})
+        Me.pnlExport.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.btnText, Me.btnXML, Me.btnExcel, Me.btnCalc, Me.btnAnhaengen, Me.btnBioTox})
         Me.pnlExport.Name = "pnlExport"
         '
         'btnText
@@ -112,6 +113,12 @@ Partial Class frmOnline
         Me.btnAnhaengen.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
         Me.btnAnhaengen.Name = "btnAnhaengen"
         '
+        'btnBioTox
+        '
+        Me.btnBioTox.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
+        Me.btnBioTox.Name = "btnBioTox"
+        Me.btnBioTox.Visible = False
+        '
         'DataGrid
         '
         Me.DataGrid.AllowUserToAddRows = False
@@ -157,6 +164,7 @@ Partial Class frmOnline
     Friend WithEvents mnCalcTabelle As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnCalcDatensatz As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents btnAnhaengen As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnBioTox As System.Windows.Forms.ToolStripButton
     Friend WithEvents DataGrid As System.Windows.Forms.DataGridView
     Friend WithEvents Timer1 As System.Windows.Forms.Timer
 End Class

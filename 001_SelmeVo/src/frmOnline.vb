@@ -51,15 +51,14 @@ Partial Friend Class frmOnline
     Friend Sub _SetText()
         Try
             Me.Text = MyParent._lang.GetLangVal(My.Resources.frmOnline, "Me.Text")
-            For Each Knopf As ToolStripItem In New ToolStripItem() {btnMessen, btnStop, btnText, btnXML, btnExcel, btnCalc, btnAnhaengen, btnDB}
+            For Each Knopf As ToolStripItem In New ToolStripItem() {btnMessen, btnStop, btnText, btnXML, btnExcel, btnCalc, btnAnhaengen, btnDB, btnBioTox}
                 Knopf.Text = MyParent._lang.GetLangVal(My.Resources.frmOnline, Knopf.Name)
             Next
             mnExcelTabelle.Text = MyParent._lang.GetLangVal(My.Resources.frmOnline, "mnTabelle")
             mnCalcTabelle.Text = mnExcelTabelle.Text
             mnExcelDatensatz.Text = MyParent._lang.GetLangVal(My.Resources.frmOnline, "mnDatensatz")
             mnCalcDatensatz.Text = mnExcelDatensatz.Text
-            Dim Namen() As String = Nothing
-            MyParent._Writer.Initialize_XML_Names(Namen, MyParent._lang.Sprache)
+            Dim Namen() As String = Spaltennamen()
             For i As Integer = 0 To DataGrid.Columns.Count - 1
                 DataGrid.Columns(i).HeaderText = Namen(i)
             Next
@@ -72,18 +71,33 @@ Partial Friend Class frmOnline
 
     Private Sub MakeTable()
         Try
-            Dim Namen() As String = Nothing
-            MyParent._Writer.Initialize_XML_Names(Namen, MyParent._lang.Sprache)
+            Dim Namen() As String = Spaltennamen()
+            Dim IstLumi As Boolean = MyParent.Last_Photometer = frmDataexport.enumPhotometer.Lumi
             dt = New DataTable("Online") With {.Locale = CI}
             For i As Integer = 0 To Namen.GetUpperBound(0)
-                dt.Columns.Add(Namen(i), Type.GetType(Spaltentypen(i)))
+                dt.Columns.Add(Namen(i), If(IstLumi AndAlso i <> 10, GetType(String), Type.GetType(Spaltentypen(i))))
             Next
+            btnBioTox.Visible = IstLumi
             dt.Columns(10).DefaultValue = True
             DataGrid.DataSource = dt
         Catch ex As Exception
             WriteError("Sub MakeTable", ex)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Beim Lumi-10 die 13 Spalten seines Speichers (Datum ... Einheit, send, Anwender, Computer), wie
+    ''' clsCopyExcel sie als Kopf schreibt; sonst die der XML-Namen.
+    ''' </summary>
+    Private Function Spaltennamen() As String()
+        Dim Namen() As String = Nothing
+        If MyParent.Last_Photometer = frmDataexport.enumPhotometer.Lumi Then
+            MyParent._Writer.Initialize_Lumi_XML_Names(Namen, MyParent._lang.Sprache)
+        Else
+            MyParent._Writer.Initialize_XML_Names(Namen, MyParent._lang.Sprache)
+        End If
+        Return Namen
+    End Function
 
     ''' <summary>
     ''' Ein Satz des Photometers, Felder durch dessen Separator getrennt: die Felder 0-9 gehen in die
@@ -278,6 +292,19 @@ Partial Friend Class frmOnline
 #End Region
 
 #Region "Export"
+
+    ''' <summary>Die Zeilen des Rasters gehen in das BioTox-Fenster (cmdNeu.ReadData).</summary>
+    Private Sub btnBioTox_Click(sender As Object, e As EventArgs) Handles btnBioTox.Click
+        Try
+            EndGridEdit()
+            With MyParent.ShowBioTox()
+                .Set_My_Parent_Form = Me
+                .ReadData()
+            End With
+        Catch ex As Exception
+            WriteError("Sub btnBioTox_Click", ex)
+        End Try
+    End Sub
 
     ''' <summary>Pfad aus dem Speichern-Dialog im Exportordner; leer bei Abbruch.</summary>
     Private Function GetExportPath(ByVal Titel As String, ByVal Filter As String, ByVal Endung As String, ByVal FilterIndex As Integer) As String
