@@ -13,6 +13,8 @@ Partial Friend Class frmOnline
     ''' <summary>Die Tabelle hinter DataGrid, ihre Spalten in der Reihenfolge des Rasters.</summary>
     Private dt As DataTable = Nothing
     Private Eingang As String = String.Empty
+    ''' <summary>Die Tabelle hat die 13 Spalten des Lumi-10; festgelegt, wenn sie angelegt wird.</summary>
+    Private IstLumi As Boolean = False
     ''' <summary>Keine Sortierspalte: die Exporte schreiben alle markierten Zeilen in ein Blatt.</summary>
     Private ReadOnly Sortierung() As Integer = {-1, -1, -1}
     Private ReadOnly Spaltentypen() As String = {My.Resources.SysStr, My.Resources.SysStr, My.Resources.SysStr, My.Resources.SysStr, My.Resources.SysStr,
@@ -71,8 +73,8 @@ Partial Friend Class frmOnline
 
     Private Sub MakeTable()
         Try
+            IstLumi = MyParent.Last_Photometer = frmDataexport.enumPhotometer.Lumi
             Dim Namen() As String = Spaltennamen()
-            Dim IstLumi As Boolean = MyParent.Last_Photometer = frmDataexport.enumPhotometer.Lumi
             dt = New DataTable("Online") With {.Locale = CI}
             For i As Integer = 0 To Namen.GetUpperBound(0)
                 dt.Columns.Add(Namen(i), If(IstLumi AndAlso i <> 10, GetType(String), Type.GetType(Spaltentypen(i))))
@@ -91,7 +93,7 @@ Partial Friend Class frmOnline
     ''' </summary>
     Private Function Spaltennamen() As String()
         Dim Namen() As String = Nothing
-        If MyParent.Last_Photometer = frmDataexport.enumPhotometer.Lumi Then
+        If IstLumi Then
             MyParent._Writer.Initialize_Lumi_XML_Names(Namen, MyParent._lang.Sprache)
         Else
             MyParent._Writer.Initialize_XML_Names(Namen, MyParent._lang.Sprache)
