@@ -1,5 +1,14 @@
 Imports System.Threading
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+<Assembly: TestCollectionOrderer("SelmeVo.Tests.ClassOrder", "SelmeVo.Tests")>
+
+''' <summary>The test classes run by name, so each run has the same order (xunit's own is random).</summary>
+Public Class ClassOrder
+    Implements ITestCollectionOrderer
+    Public Function OrderTestCollections(ByVal Collections As IEnumerable(Of Abstractions.ITestCollection)) As IEnumerable(Of Abstractions.ITestCollection) Implements ITestCollectionOrderer.OrderTestCollections
+        Return Collections.OrderBy(Function(c) c.DisplayName, StringComparer.Ordinal)
+    End Function
+End Class
 
 ''' <summary>
 ''' Helpers of the tests: a fresh data folder for the program, the main window started as the
