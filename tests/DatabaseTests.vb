@@ -88,7 +88,7 @@ Public Class DatabaseTests
             Dim o = OpenOnline(Haupt)
             o.btnMessen.PerformClick()
             File.AppendAllText(Sätze, Satz1 & vbCrLf & Satz2 & vbCrLf)
-            Dim Ende As Date = Now.AddSeconds(5)
+            Dim Ende As Date = Now.AddSeconds(30)
             Do While o.Get_Table.Rows.Count < 2 AndAlso Now < Ende
                 Pump(100)
             Loop

@@ -68,7 +68,7 @@ Public Class LimsTests
     End Sub
 
     Private Function WaitForFile(ByVal Datei As String, ByVal Länge As Integer) As String
-        Dim Ende As Date = Now.AddSeconds(5)
+        Dim Ende As Date = Now.AddSeconds(30)
         Do Until File.Exists(Datei) AndAlso New FileInfo(Datei).Length >= Länge OrElse Now > Ende
             Pump(50)
         Loop

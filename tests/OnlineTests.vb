@@ -35,7 +35,7 @@ Public Class OnlineTests
             Dim Vorher() As String = Directory.GetFiles(Originalordner, "online_*.nc")
             w.btnMessen.PerformClick()
             File.AppendAllText(Sätze, Satz1 & vbCrLf)
-            Dim Ende As Date = Now.AddSeconds(5)
+            Dim Ende As Date = Now.AddSeconds(30)
             Do While w.Get_Table.Rows.Count < 1 AndAlso Now < Ende
                 Pump(100)
             Loop

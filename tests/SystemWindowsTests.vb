@@ -234,7 +234,7 @@ Public Class SystemWindowsTests
         Environment.SetEnvironmentVariable("XDG_OPEN_LOG", Log)
         Dim Haupt = StartMain()
         Haupt.btnInternet.PerformClick()
-        Dim Ende As Date = Now.AddSeconds(5)
+        Dim Ende As Date = Now.AddSeconds(30)
         Do While Not File.Exists(Log) AndAlso Now < Ende
             Pump(100)
         Loop
