@@ -36,13 +36,12 @@ Public Class LimsTests
     End Function
 
     ''' <summary>
-    ''' Number, sample ID and value only: "1;Probe 7;12.35", no start, end or checksum, CR LF; 8N1 on a
-    ''' serial line (Mono reopening a pty with parity set fails now and then with EINVAL).
+    ''' Number, sample ID and value only: "1;Probe 7;12.35", no start, end or checksum, CR LF; on a serial
+    ''' line the settings' default parity (Even).
     ''' </summary>
     Private Sub PlainRecord(ByVal Haupt As SelmeVo.frmDataexport, ByVal Typ As Integer)
         With Haupt._LIMS
             .Type = Typ
-            .Parity = 2
             .FieldCount = 3
             .SepChar = 23
             .StartChar = 0

@@ -42,16 +42,24 @@ Public Class PumpTests
         Pump()
     End Sub
 
-    ''' <summary>The pump on the photometer's port is not asked; a port where nothing answers is given up.</summary>
+    ''' <summary>
+    ''' The pump on the photometer's port is not asked; a port where nothing answers is given up. A pump
+    ''' found before and gone now leaves none of its values in the window.
+    ''' </summary>
     <Fact>
     Public Sub WithoutAPumpAnsweringTheWindowSaysSoAndSavesNothing()
         NewDataFolder()
         Dim Haupt = StartMain()
         Haupt.Last_Com_Name = "/dev/ttyS58"
+        Dim Frueher As Process = StartDevice("/dev/ttyS57", "python3", Path.Combine(RepoRoot, "stubs", "fp100", "fp100.py"), "--sn", "SN-0815", "--rinse", "30")
         StartPump("/dev/ttyS58")
         Geraete.Add(StartDevice("/dev/ttyS59", "bash", "-c", "echo ready; exec sleep infinity"))
         Dim f = OpenWindow(Haupt)
+        Assert.Equal({"/dev/ttyS57", "SN-0815", "30"}, {f.txtPort.Text, f.txtBoardSN.Text, f.numSpuelzeit.Text})
+        StopDevice(Frueher)
+        f.cmdSuchen.PerformClick()
         Assert.Equal("---", f.txtPort.Text)
+        Assert.Equal({"", "", "0"}, {f.txtSoftware.Text, f.txtBoardSN.Text, f.numSpuelzeit.Text})
         Assert.False(f.cmdSpeichern.Enabled)
         Assert.Contains(Dialogs, Function(d) d.Contains(Haupt._lang.GetLangVal("frmFP100", "NoPump")))
         Haupt.Close()

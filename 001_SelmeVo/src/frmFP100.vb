@@ -118,6 +118,13 @@ Friend Class frmFP100
             txtPort.Text = Pumpe.Port_Name
             cmdSpeichern.Enabled = Pumpe.Is_Connected
             If Not Pumpe.Is_Connected Then
+                ' No pump: none of an earlier pump's values stays in the window.
+                For Each Feld As TextBox In {txtSoftware, txtBoardSN, txtBoardAPP, txtBoardREV, txtGeraetelaufzeit, txtPumpenLaufzeit, txtSpannung, txtExtern, txtIntern, txtPumpzeit}
+                    Feld.Clear()
+                Next
+                For Each Feld As NumericUpDown In {numSpuelzeit, numGeschwindigkeit, numIntervall, numLimit}
+                    Feld.Value = Feld.Minimum
+                Next
                 MyParent.My_Error(MyParent._lang.GetLangVal(My.Resources.frmFP100, "NoPump"))
                 Return
             End If

@@ -7,6 +7,7 @@ It answers the commands clsFP100 sends, from the values it holds and was sent:
   STX H;PPP;RRR ETX      -> stores both, STX h;PPP;RRR ETX
   binfo CR               -> 16 lines, each ended by CR (layout below, as clsFP100 reads it)
   sri N CR / srl N CR / pwm N CR -> stores request interval / request limit / pump speed, one line back
+                         (not holding the command: clsFP100 drops a chunk holding it as its echo)
 Usage: fp100.py [--sn SN] [--rinse 30] ... PORT (see --help; stubs/serial/start.sh appends PORT).
 Prints "ready" once the port is open; runs until killed.
 """
@@ -85,7 +86,7 @@ def main():
                 p.limit = v
                 return "request limit %d%s" % (v, CR)
             p.speed = v
-            return "pump pwm %d%s" % (v, CR)
+            return "pump speed %d%s" % (v, CR)
         return ""
 
     fd = os.open(p.port, os.O_RDWR | os.O_NOCTTY)
