@@ -32,6 +32,14 @@ Public Class CalibrationTests
         Return If(File.Exists(Log), File.ReadAllText(Log), String.Empty)
     End Function
 
+    ''' <summary>Clicks a cell with the mouse of the test's display (xdotool), Anzahl times in a row (2: a double click).</summary>
+    Private Shared Sub Klicken(ByVal Grid As DataGridView, ByVal s As Integer, ByVal z As Integer, ByVal Anzahl As Integer)
+        Dim Zelle As Rectangle = Grid.GetCellDisplayRectangle(s, z, False)
+        Dim p As Point = Grid.PointToScreen(New Point(Zelle.X + Zelle.Width \ 2, Zelle.Y + Zelle.Height \ 2))
+        Process.Start("xdotool", String.Join(" ", "mousemove", p.X, p.Y, "click --repeat", Anzahl, "--delay 100 1")).WaitForExit()
+        Pump(500)
+    End Sub
+
     Private Shared Function Spalte(ByVal w As frmStatistik, ByVal s As Integer) As String()
         Return w.Grid1.Rows.Cast(Of DataGridViewRow).Select(Function(r) Convert.ToString(r.Cells(s).Value, Globalization.CultureInfo.InvariantCulture)).ToArray()
     End Function
@@ -119,6 +127,12 @@ Public Class CalibrationTests
         Dim Haupt As frmDataexport = StartMain()
         Try
             Dim w As frmStatistik = DIN(Haupt)
+            ' Point 3 taken out by a double click on its OK cell stays out of the fit when another cell is clicked.
+            Klicken(w.Grid1, 3, 2, 2)
+            Klicken(w.Grid1, 2, 5, 1)
+            Dim X9() As Double = X.Where(Function(c, i) i <> 2).ToArray(), Y9() As Double = Yw.Where(Function(c, i) i <> 2).ToArray()
+            Dim B9 As Double = X9.Zip(Y9, Function(a, b2) (a - X9.Average) * (b2 - Y9.Average)).Sum() / X9.Sum(Function(a) (a - X9.Average) ^ 2)
+            Assert.Equal(B9, CType(Feld(w, "B"), Double())(0), 6)
             w.lstReg.SelectedIndex = 1
             w.lstEinheit.SelectedIndex = 1
             Dim Einheit As String = w.lstEinheit.Text
@@ -141,6 +155,7 @@ Public Class CalibrationTests
             Assert.Equal(Einheit, w.lstEinheit.Text)
             Assert.Equal(Gemessen.Select(Function(s) CDbl(s).ToString("0.000", Globalization.CultureInfo.InvariantCulture)), Spalte(w, 1))
             Assert.Equal(X.Select(Function(c) c.ToString(Globalization.CultureInfo.InvariantCulture)), Spalte(w, 2))
+            Assert.Equal("False", Spalte(w, 3)(2))
             Assert.Equal(F, Faktoren(w, 1))
             Assert.DoesNotContain("Exception", Fehlerlog(Daten))
         Finally
@@ -201,6 +216,7 @@ Public Class CalibrationTests
             Haupt.Last_Photometer = frmDataexport.enumPhotometer.PF3
             Dim w As frmStatistik = Öffnen(Haupt)
             w.cmdSuchen.PerformClick()
+            Haupt._EinstellungenFenster.cmdOK.PerformClick()
             Assert.Equal(frmDataexport.enumPhotometer.PF3, Haupt.Present_Photometer)
             Assert.Equal({"436", "525", "630"}, w.lstWellenlänge.Items.Cast(Of String))
             Assert.Equal("14", w.lstKüvette.Text)
@@ -208,9 +224,19 @@ Public Class CalibrationTests
             ' Without a method name nothing is measured.
             w.lstWellenlänge.SelectedIndex = 1
             w.lstAnzahl.SelectedIndex = 0
-            For z As Integer = 0 To 4
-                w.Grid1.Rows(z).Cells(2).Value = (z + 1).ToString(Globalization.CultureInfo.InvariantCulture)
-            Next
+            ' The concentrations typed, cleared (which disables Measure) and typed again.
+            Dim Tippen As Action = Sub()
+                                       For z As Integer = 0 To 4
+                                           w.Grid1.CurrentCell = w.Grid1.Rows(z).Cells(2)
+                                           w.Grid1.BeginEdit(True)
+                                           w.Grid1.EditingControl.Text = (z + 1).ToString(Globalization.CultureInfo.InvariantCulture)
+                                           w.Grid1.EndEdit()
+                                       Next
+                                   End Sub
+            Tippen()
+            Answers.Enqueue(DialogResult.Yes)
+            w.cmdLöschen.PerformClick()
+            Tippen()
             w.cmdMessen.PerformClick()
             Assert.DoesNotContain("<STX>MEX<ETX>", File.ReadAllText(Log))
             w.txtMethodenname.Text = "Nitrat"

@@ -831,11 +831,14 @@ Partial Friend Class frmStatistik
 #Region "Ereignisse"
 
     ''' <summary>
-    ''' A double click takes a point out of the regression or back in (column 3 is read-only).
+    ''' A double click takes a point out of the regression or back in. The clicks on a writable OK
+    ''' cell (column 3) have put it in edit mode: the edit is ended first, so leaving the cell later
+    ''' does not write the clicked tick back over the change.
     ''' </summary>
     Private Sub Grid1_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles Grid1.CellDoubleClick
         Try
             If e.RowIndex < 0 OrElse e.RowIndex > dt.Rows.Count - 1 Then Exit Sub
+            Grid1.EndEdit()
             IsIntern = True
             Dim Ok As Boolean = True
             If Not IsDBNull(dt.Rows(e.RowIndex).Item(3)) Then Ok = CBool(dt.Rows(e.RowIndex).Item(3))
@@ -851,13 +854,15 @@ Partial Friend Class frmStatistik
 
     ''' <summary>
     ''' A value the user edited (the current cell) refits a table that is already filled or
-    ''' calculated. Values written by code into other cells (Löschen, loading) do not.
+    ''' calculated, and makes Measure available again after Löschen disabled it (Measure checks the
+    ''' table itself). Values written by code into other cells (Löschen, loading) do not.
     ''' </summary>
     Private Sub Grid1_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles Grid1.CellValueChanged
         Try
             If IsIntern OrElse Not LoadIsReady Then Exit Sub
             If e.RowIndex < 0 OrElse Grid1.CurrentCell Is Nothing Then Exit Sub
             If e.RowIndex <> Grid1.CurrentCell.RowIndex OrElse e.ColumnIndex <> Grid1.CurrentCell.ColumnIndex Then Exit Sub
+            cmdMessen.Enabled = True
             If TableIsFilled OrElse IsCalculated Then NeuBerechnen()
         Catch ex As Exception
             WriteError("Sub Grid1_CellValueChanged", ex)
