@@ -69,6 +69,8 @@ Public Class LumiTests
             Assert.Equal(4.163, Ergebnis(L, "EC_20"), 3)
             ' Against the dilution, the share of the sample in % (the protocol's value) is the dilution itself.
             Assert.Equal(18.777, Ergebnis(L, "EC_50_Pro"), 3)
+            ' So the confidence range in % (the protocol's) is the window's.
+            Assert.Equal(Ergebnis(L, "conf_factor_50"), Ergebnis(L, "conf_factor_50_Pro"), 9)
             Assert.Equal(15, L.N2)
             ' Both charts: the fitted line (blue) and the 30-minute points (cyan circles).
             Assert.True(Pixel(L.Picture1.Image, Color.Blue) > 0)

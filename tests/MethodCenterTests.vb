@@ -17,7 +17,7 @@ Public Class MethodCenterTests
     ''' <summary>A method of the PF12+ itself (number 100): outside the numbers 0-49 the Method Center lists.</summary>
     Private Const Werksmethode As String = "SUM;CSB;1001;1;0;150;0;0;0;80;0;0;3;O2;0"
     ''' <summary>The database columns a PF3 method keeps through the photometer and back.</summary>
-    Private Shared ReadOnly SpaltenPF3() As String = {"METHOD_NUMBER", "METHOD_NAME", "UNIT_INDEX", "USE_20_80", "LED", "DIGITS", "E0", "X0", "X1", "X2", "REAKTION_TIME", "NEED_ZERO", "SHOW_IN_MENUE", "FOLLOWING_TEST_NUMBER"}
+    Private Shared ReadOnly SpaltenPF3() As String = {"METHOD_NUMBER", "METHOD_NAME", "UNIT_INDEX", "USE_20_80", "MINVAL", "MAXVAL", "LED", "DIGITS", "E0", "X0", "X1", "X2", "REAKTION_TIME", "NEED_ZERO", "SHOW_IN_MENUE", "FOLLOWING_TEST_NUMBER"}
 
     ''' <summary>Starts the stand-in of the model with the methods given (after NewDataFolder); Log collects what it was sent.</summary>
     Private Shared Function Photometer(ByVal Modell As String, ByVal Methoden As String, ByRef Log As String) As Process
@@ -96,6 +96,30 @@ Public Class MethodCenterTests
         End Try
     End Sub
 
+    ''' <summary>A photometer that the settings' search found stays found after their OK.</summary>
+    <Fact>
+    Public Sub ThePhotometerFoundInTheSettingsListsItsMethodsAfterOk()
+        NewDataFolder()
+        Dim Log As String = Nothing
+        Dim Geraet As Process = Photometer("PF3", Nitrat, Log)
+        Dim Haupt = StartMain()
+        Try
+            Haupt.mnEinstellungen.PerformClick()
+            Haupt._EinstellungenFenster.lstPhotometer.SelectedItem = PF3
+            Haupt._EinstellungenFenster.cmdSuchen.PerformClick()
+            Haupt._EinstellungenFenster.cmdOK.PerformClick()
+            Haupt.mnMethodCenter.PerformClick()
+            Pump()
+            Dim w = Haupt.MdiChildren.OfType(Of SelmeVo.frmMethodCenter).Single()
+            Assert.False(w.cmdReload.Visible)
+            Assert.Equal({"2001", "Nitrat"}, Zeile(w.DataGrid2, 0, "METHOD_NUMBER", "METHOD_NAME"))
+        Finally
+            Haupt.Close()
+            Pump()
+            StopDevice(Geraet)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub APf12PlusMethodMovedIntoTheDatabaseGoesBackToThePhotometer()
         NewDataFolder()
@@ -158,7 +182,9 @@ Public Class MethodCenterTests
 
             Answers.Enqueue(DialogResult.Yes)
             Wählen(w.DataGrid1, 0)
+            Dim Id As String = Zeile(w.DataGrid1, 0, "Method_ID")(0)
             w.cmdDeleteDatabaseRow.PerformClick()
+            Assert.Contains(Dialogs, Function(d) d.Contains("method " & Id & " deleted"))
             Assert.Equal({"2002"}, Zeile(w.DataGrid1, 0, "METHOD_NUMBER"))
             Assert.Equal(1, w.DataGrid1.Rows.Count)
             w.Close()
@@ -167,6 +193,38 @@ Public Class MethodCenterTests
             Assert.Equal(1, w.DataGrid1.Rows.Count)
             w.cmRestoreDeleted.PerformClick()
             Assert.Equal(2, w.DataGrid1.Rows.Count)
+        Finally
+            Haupt.Close()
+            Pump()
+            StopDevice(Geraet)
+        End Try
+    End Sub
+
+    ''' <summary>Recovering the database from a backup keeps the files before as generations: .old the current one, .old.old the former .old, ...</summary>
+    <Fact>
+    Public Sub RecoveringTheDatabaseShiftsTheEarlierGenerations()
+        NewDataFolder()
+        Dim Log As String = Nothing
+        Dim Geraet As Process = Photometer("PF3", Nitrat, Log)
+        Dim Haupt = StartMain()
+        Try
+            Dim w = Öffnen(Haupt)
+            Wählen(w.DataGrid2, 0)
+            w.cmdCopyToDatabase.PerformClick()
+            Dim Db As String = Haupt.Spezial_PF3_Methoden_Path
+            Dim Sicherung As String = Path.Combine(Haupt.Customer_Data_Path, "sicherung.xml")
+            File.Copy(Db, Sicherung)
+            File.WriteAllText(Db & ".old", "eins")
+            File.WriteAllText(Db & ".old.old", "zwei")
+            Dim Vorher As String = File.ReadAllText(Db)
+            Dim Generationen As Func(Of String()) = Function() {"", ".old", ".old.old", ".old.old.old"}.Select(Function(s) File.ReadAllText(Db & s)).ToArray()
+            Files.Enqueue(Sicherung)
+            w.cmRecover.PerformClick()
+            Assert.Equal({File.ReadAllText(Sicherung), Vorher, "eins", "zwei"}, Generationen())
+            ' Once more: the oldest generation gives way.
+            Files.Enqueue(Sicherung)
+            w.cmRecover.PerformClick()
+            Assert.Equal({File.ReadAllText(Sicherung), File.ReadAllText(Sicherung), Vorher, "eins"}, Generationen())
         Finally
             Haupt.Close()
             Pump()

@@ -71,15 +71,19 @@ Public Class PhotometerTests
         End Try
     End Sub
 
+    ''' <summary>A read while the device is off gets no data; once it is on, the next read gets the memory.</summary>
     <Fact>
     Public Sub TheMemoryReadBecomesAnOriginalThatOpensAndRestoresTheSameText()
         Dim Daten As String = NewDataFolder()
-        Dim Geraet As Process = StartDevice("COM31", "python3", Photometer, "--model", "PF3", "--memory", Speicherdatei(Daten))
+        Dim Geraet As Process = Nothing
         Dim Haupt As frmDataexport = Nothing
         Try
             Haupt = StartMain()
-            Dialogs.Clear()
             Einstellen(Haupt, frmDataexport.enumPhotometer.PF3, "COM31")
+            Haupt.mnOffline.PerformClick()
+            Assert.Contains(Dialogs, Function(d) d.Contains(Haupt._lang.GetLangVal("frmDataexport", "NoData")))
+            Geraet = StartDevice("COM31", "python3", Photometer, "--model", "PF3", "--memory", Speicherdatei(Daten))
+            Dialogs.Clear()
             Dim Vorher() As String = Directory.GetFiles(Haupt.Original_Save_Path)
             Haupt.mnOffline.PerformClick()
             Assert.Equal(Speichertext.Trim(Rahmen), Anzeige().Trim(Rahmen))
@@ -97,7 +101,7 @@ Public Class PhotometerTests
             Assert.Empty(Dialogs.Where(Function(d) Not d.StartsWith(Haupt._lang.GetLangVal("frmDataexport", "MenuOpenOriginal") & " |", StringComparison.Ordinal)))
         Finally
             Schliessen(Haupt)
-            StopDevice(Geraet)
+            If Geraet IsNot Nothing Then StopDevice(Geraet)
         End Try
     End Sub
 
@@ -124,6 +128,13 @@ Public Class PhotometerTests
             Haupt.mn_Ooffline.PerformClick()
             Assert.Contains(Dialogs, Function(d) d.Contains(Beschaedigt))
             Assert.Contains("1;Nitrat;99.5;mg/l", Anzeige())
+            ' One character broken: the text can't be decoded, so the file is no original.
+            Dim Inhalt As String = File.ReadAllText(Original, Win1252)
+            Dim Kaputt As String = Path.Combine(Haupt.Original_Save_Path, "kaputt.nc")
+            File.WriteAllText(Kaputt, Inhalt.Remove(Inhalt.Length \ 2, 1).Insert(Inhalt.Length \ 2, "*"), Win1252)
+            Files.Enqueue(Kaputt)
+            Haupt.mn_Ooffline.PerformClick()
+            Assert.Contains(Dialogs, Function(d) d.Contains(Haupt._lang.GetLangVal("clsOriginal", "WrongFile")))
 
             Dialogs.Clear()
             Haupt.Is_Save = True

@@ -109,8 +109,7 @@ Public Class SystemWindowsTests
         Dim Haupt = StartMain()
         Assert.False(Haupt.mnProbeorte.Enabled)
         Haupt.Last_Photometer = SelmeVo.frmDataexport.enumPhotometer.PF3
-        Haupt.mnSystem.ShowDropDown()
-        Haupt.mnSystem.HideDropDown()
+        Haupt.mnSystem.PerformClick()
         Assert.True(Haupt.mnProbeorte.Enabled)
         Dim w = Fenster(Of SelmeVo.frmProbenorte)(Haupt, Haupt.mnProbeorte)
         Assert.Equal(99, w.Grid1.Rows.Count)

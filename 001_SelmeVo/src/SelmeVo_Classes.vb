@@ -183,8 +183,8 @@ Friend Class clsEncryptor
                 Eingang = Eingang.Substring(0, gesuchtesZeichen)
             End If
             arrKey = System.Text.Encoding.Unicode.GetBytes(Key)
-            arrEingang = System.Convert.FromBase64String(Eingang)
             Ausgang = String.Empty
+            arrEingang = System.Convert.FromBase64String(Eingang)
             j = 0
             For i = 0 To arrEingang.Length - 1
                 If j > (arrKey.Length - 1) Then j = 0

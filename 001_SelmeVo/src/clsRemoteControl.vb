@@ -1104,7 +1104,7 @@ Class clsRemoteControl
                 With myPF3
                     .LED = CInt(Val(Felder(2).Trim))
                     .MinVal = CSng(Val(Felder(3).Trim))
-                    .MaxVal = -CSng(Val(Felder(4).Trim))
+                    .MaxVal = CSng(Val(Felder(4).Trim))
                     If CInt(Val(Felder(5).Trim)) = 1 Then .Use2080 = True Else .Use2080 = False
                     .Stellen = CInt(Val(Felder(6).Trim))
                     .E0 = CSng(Val(Felder(7).Trim))

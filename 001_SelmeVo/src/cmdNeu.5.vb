@@ -523,7 +523,7 @@ Partial Class cmdNeu
             Next
 
             SUMxy = K2 - (K6 / K1)
-            SUMxy_Pro = K5 - (K7 / K1)   '??
+            SUMxy_Pro = K3 - (K7 / K1)
 
             SUMxy = SUMxy / (N2 - 2)           '??
             SUMxy_Pro = SUMxy_Pro / (N2 - 2)   '??

@@ -18,9 +18,9 @@ Partial Class cmdNeu
         Try
             If PicBox = 1 Then
                 Y2 = (Y - Ymin_1) * FaktorY_1
-                ' Pixel Y grows downward, so the scaled value is subtracted from the height. Both
-                ' boxes measure from Höhe_2 plus a 10 pixel offset.
-                Y3 = Höhe_2 - Y2 + 10
+                ' Pixel Y grows downward, so the scaled value is subtracted from the height. Each
+                ' box measures from its own height plus a 10 pixel offset.
+                Y3 = Höhe_1 - Y2 + 10
             Else
                 Y2 = (Y - Ymin_2) * FaktorY_2
                 Y3 = Höhe_2 - Y2 + 10

@@ -35,6 +35,7 @@ Partial Friend Class frmDataexport
     Private Sub mnOffline_Click(sender As Object, e As EventArgs) Handles mnOffline.Click, btnLesen.Click
         Try
             StartMeasurement()
+            _Com1.Reset()
             Dim Speicher As String
             If Last_Photometer = enumPhotometer.Linus Then
                 Speicher = _Com1.GetLinusMem()
@@ -84,7 +85,7 @@ Partial Friend Class frmDataexport
     ''' Die Methoden der Kunden gehören zum Method Center und erscheinen mit ihm. Probenorte gibt es wie
     ''' beim Lesen der Einstellungen für das eingestellte Photometer, außer D500 und Lumi.
     ''' </summary>
-    Private Sub mnSystem_DropDownOpening(sender As Object, e As EventArgs) Handles mnSystem.DropDownOpening
+    Private Sub mnSystem_Click(sender As Object, e As EventArgs) Handles mnSystem.Click, mnSystem.DropDownOpening
         mnExportMethods.Visible = mnMethodCenter.Visible
         mnImportMethods.Visible = mnMethodCenter.Visible
         mnProbeorte.Enabled = Last_Photometer <> enumPhotometer.D500 AndAlso Last_Photometer <> enumPhotometer.Lumi

@@ -91,10 +91,15 @@ Friend Class frmEinstellungen
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
         Try
             Dim Modell As frmDataexport.enumPhotometer = CType(lstPhotometer.SelectedItem, frmDataexport.enumPhotometer)
-            If MyParent.Last_Photometer <> Modell Then MyParent.Last_Photometer = Modell
+            Dim Neu As Boolean = MyParent.Last_Photometer <> Modell OrElse MyParent.Last_Com_Name <> cboPort.Text.Trim
+            If MyParent.Last_Photometer <> Modell Then
+                MyParent.Last_Photometer = Modell
+                MyParent.Present_Photometer = frmDataexport.enumPhotometer.NotInitialized
+            End If
             MyParent.Last_Com_Name = cboPort.Text.Trim
-            ' A new port object takes the chosen model and port at once, not only after a restart.
-            MyParent.CreateNewCom()
+            ' A new port object takes a changed model or port at once, not only after a restart;
+            ' unchanged, the port object keeps the photometer a search identified.
+            If Neu Then MyParent.CreateNewCom()
             MyParent.ToolStripStatusLabel1.Text = MyParent._Photometer.Text
             MyParent.ToolStripStatusLabel5.Text = MyParent.Last_Com_Name
             MyParent._Writer.Save_Message = "   - settings: photometer " & Modell.ToString & ", port " & MyParent.Last_Com_Name

@@ -666,15 +666,15 @@ Partial Friend Class frmMethodCenter
                     OFileName = .FileName
                 End With
                 If IO.File.Exists(OFileName) Then
-                    ' Steps run from the longest suffix to the shortest, so each name is deleted
-                    ' before the next step copies onto it. File.Copy without overwrite throws on
-                    ' an existing target.
+                    ' Each generation moves one suffix older, from the oldest to the youngest, so
+                    ' each name is deleted before the next step copies onto it; the oldest
+                    ' generation is overwritten.
                     If IO.File.Exists(Methodenpfad & My.Resources.Old & My.Resources.Old) Then
-                        IO.File.Copy(Methodenpfad, Methodenpfad & My.Resources.Old & My.Resources.Old & My.Resources.Old)
+                        IO.File.Copy(Methodenpfad & My.Resources.Old & My.Resources.Old, Methodenpfad & My.Resources.Old & My.Resources.Old & My.Resources.Old, True)
                         IO.File.Delete(Methodenpfad & My.Resources.Old & My.Resources.Old)
                     End If
                     If IO.File.Exists(Methodenpfad & My.Resources.Old) Then
-                        IO.File.Copy(Methodenpfad, Methodenpfad & My.Resources.Old & My.Resources.Old)
+                        IO.File.Copy(Methodenpfad & My.Resources.Old, Methodenpfad & My.Resources.Old & My.Resources.Old)
                         IO.File.Delete(Methodenpfad & My.Resources.Old)
                     End If
                     If IO.File.Exists(Methodenpfad) Then
@@ -2044,7 +2044,7 @@ Partial Friend Class frmMethodCenter
                     dv.RowFilter = "[Method_ID] = " & SaveRowsIndexes(i).ToString(CI)
                     If dv.Count > 0 Then
                         dv.Item(0).Row("DELETED") = True
-                        SaveMessage = "   --- method " & IdIndex.ToString(CI) & " deleted from pc data base by user " & MyParent._MNUser.User_Name
+                        SaveMessage = "   --- method " & SaveRowsIndexes(i).ToString(CI) & " deleted from pc data base by user " & MyParent._MNUser.User_Name
                         MyParent._Writer.Save_Message = SaveMessage
                         MyParent.My_Information(SaveMessage)
                     End If

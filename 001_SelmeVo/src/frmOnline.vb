@@ -187,6 +187,7 @@ Partial Friend Class frmOnline
     ''' Photometer: die Schnittstelle wird geöffnet und mitgelesen, bis Stopp.
     ''' </summary>
     Private Sub btnMessen_Click(sender As Object, e As EventArgs) Handles btnMessen.Click
+        If Not MyParent._Photometer.AllowOnlineMeasurement Then Return
         Try
             If MyParent.Present_Photometer = frmDataexport.enumPhotometer.PF3 OrElse MyParent.Present_Photometer = frmDataexport.enumPhotometer.PF12P Then
                 Dim Satz As String = MeasurePF()
