@@ -53,17 +53,20 @@ Public Class MethodCenterTests
     Public Sub APf3MethodGoesFromTheDatabaseToThePhotometerAndBack()
         NewDataFolder()
         Dim Log As String = Nothing
-        Dim Geraet As Process = Photometer("PF3", Nitrat, Log)
+        Dim Geraet As Process = Photometer("PF3", Nitrat & vbLf & Nitrit, Log)
         Dim Haupt = StartMain()
         Try
             Dim w = Öffnen(Haupt)
             Assert.Equal({"2001", "Nitrat", "3", "True"}, Zeile(w.DataGrid2, 0, "METHOD_NUMBER", "METHOD_NAME", "UNIT_INDEX", "USE_20_80"))
             Wählen(w.DataGrid2, 0)
             w.cmdCopyToDatabase.PerformClick()
+            ' Both methods selected and deleted at once: each is sent DTN once.
             Answers.Enqueue(DialogResult.Yes)
             Wählen(w.DataGrid2, 0)
+            w.DataGrid2.Rows(1).Selected = True
             w.cmdDeletePhotometerRow.PerformClick()
-            Assert.Contains("<STX>DTN;2001<ETX>", File.ReadAllLines(Log))
+            Assert.Single(File.ReadAllLines(Log), "<STX>DTN;2001<ETX>")
+            Assert.Single(File.ReadAllLines(Log), "<STX>DTN;2002<ETX>")
             Assert.Equal(0, w.DataGrid2.Rows.Count)
 
             ' The database method goes to the photometer and shows in its list; printed and copied as text.
@@ -182,9 +185,8 @@ Public Class MethodCenterTests
 
             Answers.Enqueue(DialogResult.Yes)
             Wählen(w.DataGrid1, 0)
-            Dim Id As String = Zeile(w.DataGrid1, 0, "Method_ID")(0)
             w.cmdDeleteDatabaseRow.PerformClick()
-            Assert.Contains(Dialogs, Function(d) d.Contains("method " & Id & " deleted"))
+            Assert.Contains(Dialogs, Function(d) d.Contains("method 2001 deleted"))
             Assert.Equal({"2002"}, Zeile(w.DataGrid1, 0, "METHOD_NUMBER"))
             Assert.Equal(1, w.DataGrid1.Rows.Count)
             w.Close()

@@ -1964,16 +1964,19 @@ Partial Friend Class frmMethodCenter
             End If
             Dim lngRes As Integer = MyParent.My_Stop_Question_YesNo(SaveMessage)
             If lngRes = DialogResult.No Then Exit Sub
-            For i As Integer = DataGrid2.SelectedRows.Count - 1 To 0 Step -1
-                r = DataGrid2.SelectedRows(i)
+            ' From the last row up, so removing a row moves none of those still to be deleted.
+            Dim Zeilen() As DataGridViewRow = DataGrid2.SelectedRows.Cast(Of DataGridViewRow).OrderBy(Function(z) z.Index).ToArray()
+            For i As Integer = Zeilen.Length - 1 To 0 Step -1
+                r = Zeilen(i)
                 If r IsNot Nothing Then
+                    Dim Nummer As Integer = CInt(r.Cells(0).Value)
                     If MyParent.Present_Photometer = frmDataexport.enumPhotometer.PF12P Then
                         Call Delete_From_PF12P(r)
-                        SaveMessage = "   --- method " & RightPF12PMethod.Nummer.ToString(CI) & " deleted from photometer by user " & MyParent._MNUser.User_Name
-                        MyParent._Com1.RemovePF12PMethodFromList(RightPF12PMethod.Nummer)
+                        SaveMessage = "   --- method " & Nummer.ToString(CI) & " deleted from photometer by user " & MyParent._MNUser.User_Name
+                        MyParent._Com1.RemovePF12PMethodFromList(Nummer)
                     Else
                         Call Delete_From_PF3(r)
-                        SaveMessage = "   --- method " & RightPF3Method.Number.ToString(CI) & " deleted from photometer by user " & MyParent._MNUser.User_Name
+                        SaveMessage = "   --- method " & Nummer.ToString(CI) & " deleted from photometer by user " & MyParent._MNUser.User_Name
                     End If
                     DataGrid2.Rows.Remove(r)
                     DataGrid2.Refresh()
@@ -2044,7 +2047,7 @@ Partial Friend Class frmMethodCenter
                     dv.RowFilter = "[Method_ID] = " & SaveRowsIndexes(i).ToString(CI)
                     If dv.Count > 0 Then
                         dv.Item(0).Row("DELETED") = True
-                        SaveMessage = "   --- method " & SaveRowsIndexes(i).ToString(CI) & " deleted from pc data base by user " & MyParent._MNUser.User_Name
+                        SaveMessage = "   --- method " & dv.Item(0).Row.Item(1).ToString & " deleted from pc data base by user " & MyParent._MNUser.User_Name
                         MyParent._Writer.Save_Message = SaveMessage
                         MyParent.My_Information(SaveMessage)
                     End If
