@@ -283,4 +283,40 @@ Public Class CalibrationTests
             StopDevice(Geraet)
         End Try
     End Sub
+
+    ''' <summary>A D500 calibration (stubs/photometer/sender.py) cancelled while it waits for a standard frees the main window's menu and tool bar.</summary>
+    <Fact>
+    Public Sub CancellingAD500CalibrationEndsTheMeasurement()
+        Dim Daten As String = NewDataFolder()
+        Dim Geraet As Process = StartDevice("COM48", "python3", Path.Combine(RepoRoot, "stubs", "photometer", "sender.py"), "--records", Path.Combine(Daten, "records.txt"))
+        Dim Haupt As frmDataexport = StartMain()
+        Try
+            Haupt.mnEinstellungen.PerformClick()
+            Haupt._EinstellungenFenster.lstPhotometer.SelectedItem = frmDataexport.enumPhotometer.D500
+            Haupt._EinstellungenFenster.cboPort.Text = "COM48"
+            Haupt._EinstellungenFenster.cmdOK.PerformClick()
+            Dim w As frmStatistik = Öffnen(Haupt)
+            w.txtMethodenname.Text = "Nitrat"
+            w.lstWellenlänge.SelectedIndex = 0
+            w.lstKüvette.SelectedIndex = 0
+            w.lstAnzahl.SelectedIndex = 0
+            For z As Integer = 0 To 4
+                w.Grid1.Rows(z).Cells(2).Value = (z + 1).ToString(Globalization.CultureInfo.InvariantCulture)
+            Next
+            Using Abbruch As New Timer With {.Interval = 1000}
+                AddHandler Abbruch.Tick, Sub()
+                                             Abbruch.Stop()
+                                             w.cmdAbbrechen.PerformClick()
+                                         End Sub
+                Abbruch.Start()
+                w.cmdMessen.PerformClick()
+            End Using
+            Assert.True(Haupt.MenuStrip1.Enabled)
+            Assert.True(Haupt.ToolStrip1.Enabled)
+        Finally
+            Haupt.Close()
+            Pump()
+            StopDevice(Geraet)
+        End Try
+    End Sub
 End Class

@@ -95,6 +95,7 @@ Friend Class frmEinstellungen
             If MyParent.Last_Photometer <> Modell Then
                 MyParent.Last_Photometer = Modell
                 MyParent.Present_Photometer = frmDataexport.enumPhotometer.NotInitialized
+                MyParent.ToolStripStatusLabel8.Visible = False
             End If
             MyParent.Last_Com_Name = cboPort.Text.Trim
             ' A new port object takes a changed model or port at once, not only after a restart;

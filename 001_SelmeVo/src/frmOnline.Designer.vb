@@ -23,7 +23,6 @@ Partial Class frmOnline
         Me.ToolStrip1 = New System.Windows.Forms.ToolStrip()
         Me.btnMessen = New System.Windows.Forms.ToolStripButton()
         Me.btnStop = New System.Windows.Forms.ToolStripButton()
-        Me.lstWellenlänge = New System.Windows.Forms.ToolStripComboBox()
         Me.pnlExport = New System.Windows.Forms.ToolStrip()
         Me.btnText = New System.Windows.Forms.ToolStripButton()
         Me.btnXML = New System.Windows.Forms.ToolStripButton()
@@ -44,7 +43,7 @@ Partial Class frmOnline
         '
         'ToolStrip1
         '
-        Me.ToolStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.btnMessen, Me.btnStop, Me.lstWellenlänge})
+        Me.ToolStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.btnMessen, Me.btnStop})
         Me.ToolStrip1.Name = "ToolStrip1"
         '
         'btnMessen
@@ -57,12 +56,6 @@ Partial Class frmOnline
         Me.btnStop.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Text
         Me.btnStop.Enabled = False
         Me.btnStop.Name = "btnStop"
-        '
-        'lstWellenlänge
-        '
-        Me.lstWellenlänge.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.lstWellenlänge.Name = "lstWellenlänge"
-        Me.lstWellenlänge.Visible = False
         '
         'pnlExport
         '
@@ -153,7 +146,6 @@ Partial Class frmOnline
     Friend WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
     Friend WithEvents btnMessen As System.Windows.Forms.ToolStripButton
     Friend WithEvents btnStop As System.Windows.Forms.ToolStripButton
-    Friend WithEvents lstWellenlänge As System.Windows.Forms.ToolStripComboBox
     Friend WithEvents pnlExport As System.Windows.Forms.ToolStrip
     Friend WithEvents btnText As System.Windows.Forms.ToolStripButton
     Friend WithEvents btnXML As System.Windows.Forms.ToolStripButton

@@ -1,8 +1,7 @@
 ''' <summary>
 ''' Online messen: das Raster DataGrid hält die Messzeilen in einer DataTable mit den Spalten der
-''' XML-Namen (clsMessageWriter.Initialize_XML_Names; Spalte 10 "send" = Zeile wird exportiert). PF3
-''' und PF12+ messen auf Knopfdruck (MEX, MESS); die anderen Photometer senden jede Messung selbst,
-''' sie wird von der Schnittstelle mitgelesen. Jede Messung wird als Online-Original gespeichert.
+''' XML-Namen (clsMessageWriter.Initialize_XML_Names; Spalte 10 "send" = Zeile wird exportiert). Die
+''' Photometer senden jede Messung selbst, sie wird von der Schnittstelle mitgelesen. Jede Messung wird als Online-Original gespeichert.
 ''' Die Exporte (Text, XML, Excel, Calc) nehmen das Raster; weitere Export-Knöpfe kommen in pnlExport.
 ''' </summary>
 Partial Friend Class frmOnline
@@ -182,18 +181,10 @@ Partial Friend Class frmOnline
 
 #Region "Messen"
 
-    ''' <summary>
-    ''' PF3 und PF12+: eine Messung gegen die Nullküvette bei der gewählten Wellenlänge. Die anderen
-    ''' Photometer: die Schnittstelle wird geöffnet und mitgelesen, bis Stopp.
-    ''' </summary>
+    ''' <summary>Die Schnittstelle wird geöffnet und mitgelesen, bis Stopp.</summary>
     Private Sub btnMessen_Click(sender As Object, e As EventArgs) Handles btnMessen.Click
         If Not MyParent._Photometer.AllowOnlineMeasurement Then Return
         Try
-            If MyParent.Present_Photometer = frmDataexport.enumPhotometer.PF3 OrElse MyParent.Present_Photometer = frmDataexport.enumPhotometer.PF12P Then
-                Dim Satz As String = MeasurePF()
-                If Satz <> String.Empty Then Messung(Satz)
-                Return
-            End If
             If Not MyParent._Com1.Com1.IsOpen Then
                 MyParent._Com1.SetPortSettings()
                 MyParent._Com1.Com1.Open()
@@ -243,54 +234,6 @@ Partial Friend Class frmOnline
             WriteError("Sub Timer1_Tick", ex)
         End Try
     End Sub
-
-    ''' <summary>
-    ''' Extinktion log10(Null / Probe) mit drei Stellen, wie in frmStatistik, als Satz in der Form, die
-    ''' das Photometer selbst sendet. Leer, wenn abgebrochen oder ein Messwert 0 ist.
-    ''' </summary>
-    Private Function MeasurePF() As String
-        Dim IstPF12P As Boolean = MyParent.Present_Photometer = frmDataexport.enumPhotometer.PF12P
-        Try
-            If lstWellenlänge.Items.Count = 0 Then
-                If IstPF12P Then
-                    For i As Integer = 0 To 6
-                        lstWellenlänge.Items.Add(MyParent.GetPhotometerWavelength(i, False).Trim)
-                    Next
-                Else
-                    For Each LED As Integer In {1, 2, 4}
-                        lstWellenlänge.Items.Add(MyParent.GetPhotometerWavelength(LED, True).Trim)
-                    Next
-                End If
-                lstWellenlänge.SelectedIndex = 0
-                lstWellenlänge.Visible = True
-            End If
-            Dim Index As Integer = lstWellenlänge.SelectedIndex
-            ' Asks for the cuvette, measures it and returns the reading; 0 when cancelled or nothing came.
-            Dim Messe = Function(Frage As String) As Integer
-                            Select Case MyParent.My_Warn_Question_YesNoCancel(Frage)
-                                Case 2, 7
-                                    Return 0
-                            End Select
-                            MyParent.StartMeasurement()
-                            Dim Wert As Integer = If(IstPF12P, MyParent._Com1.MeasurePF12P(Index), MyParent._Com1.MeasurePF3(Index))
-                            MyParent.EndMeasurement()
-                            If Wert = 0 Then MyParent.My_Error(MyParent._lang.GetLangVal(My.Resources.frmDataexport, "NoData"))
-                            Return Wert
-                        End Function
-            Dim Null As Integer = Messe(MyParent._lang.GetLangVal(My.Resources.frmDataexport, "MessageBox NullKuvette"))
-            If Null = 0 Then Return String.Empty
-            Dim Probe As Integer = Messe(MyParent._lang.GetLangVal(My.Resources.frmOnline, "InsertSample"))
-            If Probe = 0 Then Return String.Empty
-            Dim Extinktion As Double = Math.Round(Math.Log10(Null / Probe), 3)
-            Dim Nummer As String = (dt.Rows.Count + 1).ToString(CI)
-            Return String.Join(MyParent._Photometer.Separator, New String() {Nummer, lstWellenlänge.Text & " nm", String.Empty, MyParent.Get_Date_String, MyParent.Get_Time_String,
-                                                                            Nummer, Extinktion.ToString("0.000", CI), "Abs", String.Empty, "3"})
-        Catch ex As Exception
-            MyParent.EndMeasurement()
-            WriteError("Function MeasurePF", ex)
-        End Try
-        Return String.Empty
-    End Function
 
 #End Region
 

@@ -792,6 +792,7 @@ Partial Friend Class frmStatistik
                     If MyParent.Break Then
                         Timer1.Enabled = False
                         lblPos.Text = String.Empty
+                        frmDataexport.StopMeasurement()
                         Return False
                     End If
                     Dim Ende As Integer = Eingang.IndexOf(vbCr, StringComparison.Ordinal)
