@@ -291,10 +291,7 @@ Public Class CalibrationTests
         Dim Geraet As Process = StartDevice("COM48", "python3", Path.Combine(RepoRoot, "stubs", "photometer", "sender.py"), "--records", Path.Combine(Daten, "records.txt"))
         Dim Haupt As frmDataexport = StartMain()
         Try
-            Haupt.mnEinstellungen.PerformClick()
-            Haupt._EinstellungenFenster.lstPhotometer.SelectedItem = frmDataexport.enumPhotometer.D500
-            Haupt._EinstellungenFenster.cboPort.Text = "COM48"
-            Haupt._EinstellungenFenster.cmdOK.PerformClick()
+            PhotometerTests.Einstellen(Haupt, frmDataexport.enumPhotometer.D500, "COM48")
             Dim w As frmStatistik = Öffnen(Haupt)
             w.txtMethodenname.Text = "Nitrat"
             w.lstWellenlänge.SelectedIndex = 0

@@ -31,7 +31,7 @@ Public Class PhotometerTests
     End Function
 
     ''' <summary>Sets model and port in the settings window as a user does, and closes it with OK.</summary>
-    Private Shared Sub Einstellen(ByVal Haupt As frmDataexport, ByVal Modell As frmDataexport.enumPhotometer, ByVal Port As String)
+    Friend Shared Sub Einstellen(ByVal Haupt As frmDataexport, ByVal Modell As frmDataexport.enumPhotometer, ByVal Port As String)
         Haupt.mnEinstellungen.PerformClick()
         Haupt._EinstellungenFenster.lstPhotometer.SelectedItem = Modell
         Haupt._EinstellungenFenster.cboPort.Text = Port

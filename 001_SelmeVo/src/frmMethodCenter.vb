@@ -1998,7 +1998,6 @@ Partial Friend Class frmMethodCenter
     Private Sub cmdDeleteDatabaseRow_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdDeleteDatabaseRow.Click
         If MyParent.ShowNoRights Then Return
         Dim SaveMessage As String = String.Empty
-        Dim IdIndex As Integer = -99
         Dim r As DataGridViewRow = Nothing
         Dim SaveRowsIndexes() As Integer = Nothing
         If MyParent.ShowNoRights Then Return

@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Online messen: das Raster DataGrid hält die Messzeilen in einer DataTable mit den Spalten der
 ''' XML-Namen (clsMessageWriter.Initialize_XML_Names; Spalte 10 "send" = Zeile wird exportiert). Die
-''' Photometer senden jede Messung selbst, sie wird von der Schnittstelle mitgelesen. Jede Messung wird als Online-Original gespeichert.
+''' Photometer senden jede Messung selbst, sie wird von der Schnittstelle mitgelesen. Jede Messung
+''' wird als Online-Original gespeichert.
 ''' Die Exporte (Text, XML, Excel, Calc) nehmen das Raster; weitere Export-Knöpfe kommen in pnlExport.
 ''' </summary>
 Partial Friend Class frmOnline
