@@ -38,11 +38,14 @@ Public Class MethodCenterTests
         Return w
     End Function
 
-    ''' <summary>Selects a row and clicks it as a user does (the window loads the method behind it).</summary>
+    ''' <summary>Selects a row and clicks into it as a user does (the window loads the method behind it).</summary>
     Private Shared Sub Wählen(ByVal Grid As DataGridView, ByVal z As Integer)
         Grid.ClearSelection()
         Grid.Rows(z).Selected = True
-        GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Grid, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+        Dim Zelle As Rectangle = Grid.GetCellDisplayRectangle(0, z, False)
+        For Each Ereignis As String In {"OnMouseDown", "OnMouseUp", "OnMouseClick"}
+            GetType(Control).GetMethod(Ereignis, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Grid, New Object() {New MouseEventArgs(MouseButtons.Left, 1, Zelle.X + 5, Zelle.Y + 5, 0)})
+        Next
     End Sub
 
     Private Shared Function Zeile(ByVal Grid As DataGridView, ByVal z As Integer, ParamArray Spalten() As String) As String()
@@ -53,19 +56,27 @@ Public Class MethodCenterTests
     Public Sub APf3MethodGoesFromTheDatabaseToThePhotometerAndBack()
         NewDataFolder()
         Dim Log As String = Nothing
-        Dim Geraet As Process = Photometer("PF3", Nitrat & vbLf & Nitrit, Log)
+        Dim Geraet As Process = Photometer("PF3", Nitrat & vbLf & Nitrit & vbLf & Nitrit.Replace("2002", "2003"), Log)
         Dim Haupt = StartMain()
         Try
             Dim w = Öffnen(Haupt)
             Assert.Equal({"2001", "Nitrat", "3", "True"}, Zeile(w.DataGrid2, 0, "METHOD_NUMBER", "METHOD_NAME", "UNIT_INDEX", "USE_20_80"))
             Wählen(w.DataGrid2, 0)
+            Assert.Equal(3, w.DataGrid2.Rows.Count)
             w.cmdCopyToDatabase.PerformClick()
-            ' Both methods selected and deleted at once: each is sent DTN once.
+            ' Two methods selected and deleted at once: each is sent DTN once, and the table behind
+            ' the list keeps only the other.
+            Answers.Enqueue(DialogResult.Yes)
+            Wählen(w.DataGrid2, 1)
+            w.DataGrid2.Rows(2).Selected = True
+            w.cmdDeletePhotometerRow.PerformClick()
+            Assert.Single(File.ReadAllLines(Log), "<STX>DTN;2002<ETX>")
+            Assert.Single(File.ReadAllLines(Log), "<STX>DTN;2003<ETX>")
+            Assert.Equal({2001}, CType(w.DataGrid2.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) CInt(r(0))))
             Answers.Enqueue(DialogResult.Yes)
             Wählen(w.DataGrid2, 0)
-            w.DataGrid2.Rows(1).Selected = True
+            w.DataGrid2.SelectAll()
             w.cmdDeletePhotometerRow.PerformClick()
-            Assert.Single(File.ReadAllLines(Log), "<STX>DTN;2001<ETX>")
             Assert.Single(File.ReadAllLines(Log), "<STX>DTN;2002<ETX>")
             Assert.Equal(0, w.DataGrid2.Rows.Count)
 

@@ -308,6 +308,7 @@ Partial Class frmMethodCenter
         '
         'DataGrid2
         '
+        Me.DataGrid2.AllowUserToAddRows = False
         Me.DataGrid2.ColumnHeadersHeightSizeMode = System.Windows.Forms.DataGridViewColumnHeadersHeightSizeMode.AutoSize
         Me.DataGrid2.ContextMenuStrip = Me.ContextMenuStrip2
         Me.DataGrid2.Location = New System.Drawing.Point(16, 22)

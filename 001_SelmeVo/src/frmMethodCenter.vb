@@ -1978,8 +1978,7 @@ Partial Friend Class frmMethodCenter
                         Call Delete_From_PF3(r)
                         SaveMessage = "   --- method " & Nummer.ToString(CI) & " deleted from photometer by user " & MyParent._MNUser.User_Name
                     End If
-                    DataGrid2.Rows.Remove(r)
-                    DataGrid2.Refresh()
+                    Call RemoveFromRightTable(Nummer)
                     MyParent._Writer.Save_Message = SaveMessage
                     MyParent.My_Information(SaveMessage)
                 End If

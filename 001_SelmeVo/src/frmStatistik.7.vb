@@ -792,6 +792,9 @@ Partial Friend Class frmStatistik
                     If MyParent.Break Then
                         Timer1.Enabled = False
                         lblPos.Text = String.Empty
+                        For i As Integer = 0 To Zeile
+                            Grid1.Rows(i).Cells(1).Style.BackColor = Color.White
+                        Next
                         frmDataexport.StopMeasurement()
                         Return False
                     End If
