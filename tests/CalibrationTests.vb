@@ -300,14 +300,8 @@ Public Class CalibrationTests
             For z As Integer = 0 To 4
                 w.Grid1.Rows(z).Cells(2).Value = (z + 1).ToString(Globalization.CultureInfo.InvariantCulture)
             Next
-            Using Abbruch As New Timer With {.Interval = 1000}
-                AddHandler Abbruch.Tick, Sub()
-                                             Abbruch.Stop()
-                                             w.cmdAbbrechen.PerformClick()
-                                         End Sub
-                Abbruch.Start()
-                w.cmdMessen.PerformClick()
-            End Using
+            SpäterKlicken(w.cmdAbbrechen, 1000)
+            w.cmdMessen.PerformClick()
             Assert.True(Haupt.MenuStrip1.Enabled)
             Assert.True(Haupt.ToolStrip1.Enabled)
         Finally

@@ -190,12 +190,7 @@ Public Class LumiTests
                                            End Sub
             Answers.Enqueue(DialogResult.Yes)
             ' The read runs until the user stops it.
-            Dim Stopp As New Timer With {.Interval = 100}
-            AddHandler Stopp.Tick, Sub()
-                                       Stopp.Stop()
-                                       L.cmdAbbrechen.PerformClick()
-                                   End Sub
-            Stopp.Start()
+            SpäterKlicken(L.cmdAbbrechen, 100)
             L.cmdLesen.PerformClick()
             Pump(100)
 

@@ -51,6 +51,16 @@ Friend Module TestSupport
         Return Haupt
     End Function
 
+    ''' <summary>Clicks the button once after the time given, while a click that waits for the user runs (a read, a measurement).</summary>
+    Friend Sub SpäterKlicken(ByVal Knopf As Button, ByVal Millisekunden As Integer)
+        Dim Uhr As New System.Windows.Forms.Timer With {.Interval = Millisekunden}
+        AddHandler Uhr.Tick, Sub()
+                                 Uhr.Dispose()
+                                 Knopf.PerformClick()
+                             End Sub
+        Uhr.Start()
+    End Sub
+
     ''' <summary>Lets the window messages run for a while.</summary>
     Friend Sub Pump(Optional ByVal Millisekunden As Integer = 300)
         Dim Ende As Date = Now.AddMilliseconds(Millisekunden)
