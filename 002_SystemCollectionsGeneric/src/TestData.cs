@@ -59,8 +59,8 @@ namespace System.Collections.Generic
 
          public void WriteXml(System.Xml.XmlWriter writer)
         {
-            // Any exception during writing is caught and dropped, which can leave the written XML
-            // partial without the caller knowing.
+            // Any exception during writing is passed on to the caller, since the written XML
+            // may be partial.
             try
             {
                 XmlSerializer keySerializer = new XmlSerializer(typeof(TKey));
@@ -85,6 +85,7 @@ namespace System.Collections.Generic
             catch (Exception e)
             {
                 var dummy = e.Message;
+                throw;
             }
         }
         #endregion
