@@ -19,7 +19,6 @@ Friend Class clsFP100
 
     Friend WithEvents Com1 As SerialPort = Nothing
     Friend Com1Stream As IO.Stream = Nothing
-    ' /* solution for issue #9 */
     Private ReadOnly SpectrometerPort As String = String.Empty
     Private Command As String = String.Empty
     Private ReadMode As Integer = 0
@@ -203,7 +202,6 @@ Friend Class clsFP100
         ' FindPump() wird -nach dem MyParent gesetzt wurde- "von aussen" aufgerufen
 
         Try
-            ' /* solution for issue #9 */
             SpectrometerPort = Spectrometer_Port
         Catch ex As Exception
             WriteError("Sub New", ex)
@@ -266,7 +264,6 @@ Friend Class clsFP100
 
             Me.Is_Connected = False
             For i As Integer = 0 To strArray.GetUpperBound(0)
-                ' /* solution for issue #9 */
                 If strArray(i) <> Me.SpectrometerPort Then
                     If Com1.IsOpen Then Com1.Close()
                     Com1.PortName = strArray(i)
@@ -385,7 +382,6 @@ Friend Class clsFP100
             If Me.ComEingang.Length > 0 AndAlso Me.ComEingang <> "ERROR" Then
                 If Me.ComEingang.IndexOf(Me.STX) > -1 Then
                     If Me.ComEingang.IndexOf(Me.ETX) > -1 Then
-                        ' /* solution for issue #17 */
                         If Me.ComEingang.IndexOf("h" & Me.SEP, StringComparison.CurrentCulture) > -1 Then
                             ' IsMode0Complete has already cut the reply to one STX..ETX frame.
                             ' Substring(3) drops STX, h and the separator, and the next line drops

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports SelmeVo
 
 ''' <summary>
-''' Job 5: a method by calibration (frmStatistik): the DIN 32645 example fitted and its report
+''' A method by calibration (frmStatistik): the DIN 32645 example fitted and its report
 ''' printed, degree 2 and the fit through zero, the method saved to an encrypted file and loaded
 ''' back, and a method measured with the PF3 stand-in (stubs/photometer), sent to it through
 ''' frmSaveMethod and read back with GTD. The expected values are worked out by hand.

@@ -2,7 +2,7 @@ Imports System.Data.Odbc
 Imports SelmeVo
 
 ''' <summary>
-''' Job 4e: the database settings window and the online window's export to a database, through ODBC
+''' The database settings window and the online window's export to a database, through ODBC
 ''' against the MariaDB server that .ci/run starts (database and user selmevo, see README.md).
 ''' </summary>
 Public Class DatabaseTests

@@ -1,6 +1,6 @@
 Imports System.Text
 
-''' <summary>Job 4c/4d: the Excel and LibreOffice Calc exports of the online window, read back from the stand-ins' files.</summary>
+''' <summary>The Excel and LibreOffice Calc exports of the online window, read back from the stand-ins' files.</summary>
 Public Class ExportTests
 
     ''' <summary>The sheets of a file the Excel or Calc stand-in wrote: name, then rows of cells (text without a leading ').</summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 8: the LIMS window (frmLIMS) and sending the marked online rows through clsSendToLIMS to a
+''' The LIMS window (frmLIMS) and sending the marked online rows through clsSendToLIMS to a
 ''' file, to the LIS stand-in (stubs/lims/lis.py) on a serial pty pair and over TCP on 127.0.0.1.
 ''' </summary>
 Public Class LimsTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 7: the BioTox / Lumi window (cmdNeu). The expected numbers are worked out by hand from the
+''' The BioTox / Lumi window (cmdNeu). The expected numbers are worked out by hand from the
 ''' window's simulation series: gamma = inhibition / (100 - inhibition), rounded to 4 places; rows
 ''' with a gamma below 0.009 are not used ("-"); a straight line log10 C = A x log10 G + B through
 ''' the used rows by least squares; EC50 = 10^B (gamma 1), EC20 = 10^(A x log10 0.25 + B) (gamma 0.25).

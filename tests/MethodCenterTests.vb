@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 6: the Method Center (frmMethodCenter) between the PC method database and the methods of a
+''' The Method Center (frmMethodCenter) between the PC method database and the methods of a
 ''' PF3 or PF12+ stand-in (stubs/photometer), and the customer methods export and import.
 ''' </summary>
 Public Class MethodCenterTests

@@ -1,6 +1,6 @@
 Imports System.Text
 
-''' <summary>Job 4: the online window (frmOnline), its measurements and originals, the text and XML exports.</summary>
+''' <summary>The online window (frmOnline), its measurements and originals, the text and XML exports.</summary>
 Public Class OnlineTests
 
     ''' <summary>Two records of the online test data: the second has the further fields TYPE ... EST.</summary>

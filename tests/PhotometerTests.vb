@@ -1,7 +1,7 @@
 Imports SelmeVo
 
 ''' <summary>
-''' Jobs 2 and 3: the settings window and the search for the photometer, reading its memory into an
+''' The settings window and the search for the photometer, reading its memory into an
 ''' encrypted netCDF original, and opening and restoring originals; against the photometer stand-in
 ''' (stubs/photometer) on a pseudo-terminal.
 ''' </summary>

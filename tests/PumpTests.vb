@@ -1,4 +1,4 @@
-''' <summary>Job 11: the FP 100 pump window over clsFP100, with the pump stand-in (stubs/fp100) on a pty pair.</summary>
+''' <summary>The FP 100 pump window over clsFP100, with the pump stand-in (stubs/fp100) on a pty pair.</summary>
 Public Class PumpTests
     Implements IDisposable
 

@@ -1,4 +1,4 @@
-''' <summary>Job 1: start and close; the settings and the language file the start rests on.</summary>
+''' <summary>Start and close; the settings and the language file the start rests on.</summary>
 Public Class StartTests
 
     <Fact>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 9 and the rest of job 10: the windows of the System menu (addresses and letterhead, log files,
+''' The windows of the System menu (addresses and letterhead, log files,
 ''' sample places, GUID register, company name, rights report), copying the graphic and the Internet
 ''' button, each through its menu item or button.
 ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 13: Info > Update suchen against the update server stand-in (stubs/UpdateServer, port 80 of
+''' Info > Update suchen against the update server stand-in (stubs/UpdateServer, port 80 of
 ''' www.vendor.example, which /etc/hosts points at 127.0.0.1). The program's version is 5.0.0.
 ''' </summary>
 Public Class UpdateTests
