@@ -377,7 +377,7 @@ Friend Class clsDataProductVersion
         Dim kResult As String
         Dim kSplit() As String
 
-        kSplit = Version.Split(CChar("."))
+        kSplit = Version.Split("."c)
         kResult = String.Empty
 
         If kSplit(3) <> "0" Then

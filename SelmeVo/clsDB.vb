@@ -356,7 +356,7 @@ Friend Class clsDB
                 ' "3.14" -> 3.14. Val also stops at the first non-numeric character: "12abc" ->
                 ' 12.
                 Wert = Wert.Replace(",", ".")
-                Wert = CDbl(Val(Wert)).ToString(CI).Trim
+                Wert = Val(Wert).ToString(CI).Trim
                 'Falls trotzdem falscher Punkt auf deutschen Rechnern
                 Wert = Wert.Replace(",", ".")
                 Return Wert & ", "
@@ -401,7 +401,7 @@ Friend Class clsDB
             ElseIf Me.FieldType(i + 1) = "double" Then
                 If Wert = "---" Then Wert = "-99"
                 Wert = Wert.Replace(",", ".")
-                Return CDbl(Val(Wert))
+                Return Val(Wert)
             Else
                 Return Wert
             End If

@@ -579,7 +579,7 @@ Class clsRemoteControl
                 Eingang = Eingang.Replace(Chr(23), ";")
                 ' Dropping a trailing ';' keeps Split from producing an empty last field.
                 If Eingang.Substring(Eingang.Length - 1, 1) = ";" Then Eingang = Eingang.Substring(0, Eingang.Length - 1)
-                Felder = Eingang.Split(New Char() {CChar(";")})
+                Felder = Eingang.Split(New Char() {";"c})
             End If
             If Felder Is Nothing Then
                 Return -1
@@ -1008,7 +1008,7 @@ Class clsRemoteControl
             Dim SendString$ = STX & "MEX" & ETX
             WaitForData(SendString, True)
             If ComEingang.Trim.Length < 40 Then Return 0
-            Dim Zeilen$() = ComEingang.Split(New Char() {CChar(";")})
+            Dim Zeilen$() = ComEingang.Split(New Char() {";"c})
             If Zeilen.GetUpperBound(0) < 8 Then Return 0
             Dim f As Integer = 0
             Select Case WL_Index
@@ -1035,7 +1035,7 @@ Class clsRemoteControl
             Dim SendString$ = STX & "GTN" & ETX
             WaitForData(SendString, True)
             If ComEingang.Trim.Length < 10 Then Return New Integer() {-99}
-            Dim Zeilen$() = ComEingang.Split(New Char() {CChar(";")})
+            Dim Zeilen$() = ComEingang.Split(New Char() {";"c})
             If Zeilen.GetUpperBound(0) < 2 Then Return New Integer() {-99}
             ' Fields start at index 2; anything after a '^' in a field is dropped before the
             ' number is read.
@@ -1086,7 +1086,7 @@ Class clsRemoteControl
                 ' The reply holds three ETX-separated records: settings and flags, LED and
                 ' calibration values, and the test name in field 3.
                 Dim Zeilen$() = ComEingang.Split(New Char() {CChar(ETX)})
-                Dim Felder$() = Zeilen(0).Split(New Char() {CChar(";")}) ' noch die Überschrift abstrennen
+                Dim Felder$() = Zeilen(0).Split(New Char() {";"c}) ' noch die Überschrift abstrennen
                 With myPF3
                     .Number = CInt(Val(Felder(1).Trim))
                     .UnitIndex = CInt(Val(Felder(2).Trim))
@@ -1100,7 +1100,7 @@ Class clsRemoteControl
                     If CInt(Val(Felder(10).Trim)) = 1 Then .ShowInMenu = True Else .ShowInMenu = False
                 End With
                 Felder = Nothing
-                Felder = Zeilen(1).Split(New Char() {CChar(";")})
+                Felder = Zeilen(1).Split(New Char() {";"c})
                 With myPF3
                     .LED = CInt(Val(Felder(2).Trim))
                     .MinVal = CSng(Val(Felder(3).Trim))
@@ -1116,7 +1116,7 @@ Class clsRemoteControl
                     .Xln = CSng(Val(Felder(13).Trim))
                 End With
                 Felder = Nothing
-                Felder = Zeilen(2).Split(New Char() {CChar(";")})
+                Felder = Zeilen(2).Split(New Char() {";"c})
                 With myPF3
                     .TestName = New SerializableDictionary(Of Integer, String) From {{0, Felder(3).Trim}}
                     ' Reads the block letter from the PF3 held by the parent's _Com1, not from
@@ -1143,7 +1143,7 @@ Class clsRemoteControl
             Dim SendString$ = STX & "DTN;" & MethodNumber.ToString(CI).Trim & ETX
             WaitForData(SendString, True)
             If ComEingang.Trim.Length < 10 Then Return False
-            Dim Felder$() = ComEingang.Split(New Char() {CChar(";")})
+            Dim Felder$() = ComEingang.Split(New Char() {";"c})
             If Felder.GetUpperBound(0) < 2 Then Return False
             If Felder(2).Length > 1 Then Felder(2) = Felder(2).Substring(0, 1)
             If CInt(Val(Felder(2))) = 0 Then Return True
@@ -1266,7 +1266,7 @@ Class clsRemoteControl
             If ComEingang.Trim.Length < 7 Then Return 0
             ' Drops the first and the last character of the reply.
             ComEingang = ComEingang.Substring(1, ComEingang.Length - 2)
-            Dim Felder$() = ComEingang.Split(New Char() {CChar(";")})
+            Dim Felder$() = ComEingang.Split(New Char() {";"c})
             If Felder.GetUpperBound(0) < 2 Then Return 0
             Dim Result As Integer = CInt(Val(Felder(2)))
             Return Result
@@ -1341,7 +1341,7 @@ Class clsRemoteControl
                 ' this reply contained.
                 lstPF12P_Methoden = New List(Of clsPF12PMethod)
                 For i As Integer = 1 To Felder.GetUpperBound(0)
-                    Dim Item$() = Felder(i).Split(New Char() {CChar(";")}) ' noch die Überschrift abstrennen
+                    Dim Item$() = Felder(i).Split(New Char() {";"c}) ' noch die Überschrift abstrennen
                     Pf12Method = New clsPF12PMethod
                     With Pf12Method
                         .ID = i - 1
@@ -1415,7 +1415,7 @@ Class clsRemoteControl
             Dim SendString$ = STX & "DUM;" & Code.ToString(CI).Trim & ETX
             WaitForData(SendString, True)
             If ComEingang.Trim.Length < 9 Then Return False 'ComEingang = "DUM;002;F1"
-            Dim Felder$() = ComEingang.Split(New Char() {CChar(";")})
+            Dim Felder$() = ComEingang.Split(New Char() {";"c})
             If Felder.GetUpperBound(0) < 2 Then Return False
             If Felder(2).Length > 1 Then Felder(2) = Felder(2).Substring(0, 1)
             If CInt(Val(Felder(2))) = 0 Then Return True

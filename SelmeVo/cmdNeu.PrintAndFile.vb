@@ -83,10 +83,10 @@ Partial Friend Class cmdNeu
             ' second chart starts at x = 70 + 320 = 390.
             Dim BildBreite As Integer = CInt(Picture1.Image.Width * 0.8)
             Dim BildHoehe As Integer = CInt(Picture1.Image.Height * 0.8)
-            R1 = New Rectangle(CInt(60), CInt(CInt(Y)), CInt(BildBreite), CInt(BildHoehe))
+            R1 = New Rectangle(60, CInt(Y), BildBreite, BildHoehe)
             Call MyParent.ScaleImage(e.Graphics, Picture1.Image, R1)
 
-            R1 = New Rectangle(CInt(CInt(70) + BildBreite), CInt(CInt(Y)), CInt(BildBreite), CInt(BildHoehe))
+            R1 = New Rectangle(70 + BildBreite, CInt(Y), BildBreite, BildHoehe)
             Call MyParent.ScaleImage(e.Graphics, Picture2.Image, R1)
 
             ' Moves past the charts plus a gap: a 240 px high chart advances Y by 288.

@@ -513,12 +513,12 @@ Partial Friend Class frmDataexport
                         .Image = Image.FromFile(_ImagePath)
                         .Image_Name = _ImagePath
                         ' Index is one-based, so the second row gives Index 2.
-                        .Index = CInt(_Counter + 1)
+                        .Index = _Counter + 1
                         .Position = CInt(_dtRow.Item(7))
-                        .Z1L = CStr(_dtRow.Item(1).ToString)
-                        .Z1R = CStr(_dtRow.Item(2).ToString)
-                        .Z2 = CStr(_dtRow.Item(3).ToString)
-                        .Z3 = CStr(_dtRow.Item(4).ToString)
+                        .Z1L = _dtRow.Item(1).ToString
+                        .Z1R = _dtRow.Item(2).ToString
+                        .Z2 = _dtRow.Item(3).ToString
+                        .Z3 = _dtRow.Item(4).ToString
                         .ImageSize = CInt(_dtRow.Item(9))
                         .ImagePosition = CInt(_dtRow.Item(10))
                         .Use_Logo = CBool(_dtRow.Item(11))
@@ -536,12 +536,12 @@ Partial Friend Class frmDataexport
                     With _Customer
                         .Image = My.Resources._letter_head
                         .Image_Name = "---"
-                        .Index = CInt(_Counter + 1)
+                        .Index = _Counter + 1
                         .Position = CInt(_dtRow.Item(7))
-                        .Z1L = CStr(_dtRow.Item(1).ToString)
-                        .Z1R = CStr(_dtRow.Item(2).ToString)
-                        .Z2 = CStr(_dtRow.Item(3).ToString)
-                        .Z3 = CStr(_dtRow.Item(4).ToString)
+                        .Z1L = _dtRow.Item(1).ToString
+                        .Z1R = _dtRow.Item(2).ToString
+                        .Z2 = _dtRow.Item(3).ToString
+                        .Z3 = _dtRow.Item(4).ToString
                         .ImageSize = CInt(_dtRow.Item(9))
                         .ImagePosition = CInt(_dtRow.Item(10))
                         .Use_Logo = True

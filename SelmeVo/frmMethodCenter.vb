@@ -763,7 +763,7 @@ Partial Friend Class frmMethodCenter
                 dgvr = T.Rows(i)
                 If dgvr IsNot Nothing Then
                     line = dgvr.Cells(1).Value.ToString.Trim
-                    If CStr(line) = String.Empty Then
+                    If line = String.Empty Then
                         T.Rows.Remove(dgvr)
                     End If
                     i += 1
@@ -962,7 +962,7 @@ Partial Friend Class frmMethodCenter
                             Try
                                 dr2 = ds2.Tables("RightTable").NewRow
                                 dr2.Item(0) = PF3Method.Number
-                                dr2.Item(1) = CStr(PF3Method.TestName.Item(0).ToString)
+                                dr2.Item(1) = PF3Method.TestName.Item(0).ToString
                                 dr2.Item(2) = PF3Method.UnitIndex
                                 dr2.Item(3) = PF3Method.Use2080
                                 ds2.Tables("RightTable").Rows.Add(dr2)
@@ -990,7 +990,7 @@ Partial Friend Class frmMethodCenter
             With LeftPF3Method
                 .ID = CInt(r.Cells("METHOD_ID").Value)
                 .BlockType = CInt(r.Cells("BLOCK_TYPE").Value)
-                .ChangeInDevice = CType(1, Pf3Objects.eTestChangeTypes)
+                .ChangeInDevice = Pf3Objects.eTestChangeTypes.add
                 .E0 = CSng(r.Cells("E0").Value)
                 .FollowingTestNumber = CInt(r.Cells("FOLLOWING_TEST_NUMBER").Value)
                 .IsActive = CBool(r.Cells("IS_ACTIVE").Value)
@@ -1059,7 +1059,7 @@ Partial Friend Class frmMethodCenter
                 dr.Item("SHOW_IN_MENUE") = .ShowInMenu
                 dr.Item("USE_20_80") = .Use2080
                 dr.Item("DIGITS") = .Stellen
-                dr.Item("METHOD_NAME") = CStr(.TestName.Item(0)).Trim
+                dr.Item("METHOD_NAME") = .TestName.Item(0).Trim
                 dr.Item("UNIT_INDEX") = .UnitIndex
                 dr.Item("X0") = .X0
                 dr.Item("X1") = .X1
@@ -1086,7 +1086,7 @@ Partial Friend Class frmMethodCenter
         Try
             Dim dr As DataRow = ds2.Tables("RightTable").NewRow
             dr.Item(0) = Neu.Number
-            dr.Item(1) = CStr(Neu.TestName.Item(0).ToString)
+            dr.Item(1) = Neu.TestName.Item(0).ToString
             dr.Item(2) = Neu.UnitIndex
             dr.Item(3) = Neu.Use2080
             ds2.Tables("RightTable").Rows.Add(dr)
@@ -1144,7 +1144,7 @@ Partial Friend Class frmMethodCenter
                 Return String.Empty
             End If
             With Method
-                TextMessage.Append(MyParent._lang.GetLangVal(My.Resources.frmScandaten, "Label1") & " : " & CStr(.TestName.Item(0).ToString) & vbNewLine)
+                TextMessage.Append(MyParent._lang.GetLangVal(My.Resources.frmScandaten, "Label1") & " : " & .TestName.Item(0).ToString & vbNewLine)
                 TextMessage.Append(MyParent._lang.GetLangVal(My.Resources.Photometer, "Nummer") & " : " & .Number.ToString(CI) & vbNewLine)
                 TextMessage.Append(MyParent._lang.GetLangVal("frmCreateMethod", "WL") & " : " & MyParent.GetPhotometerWavelength(.LED, True) & " nm" & vbNewLine)
                 TextMessage.Append(MyParent._lang.GetLangVal(My.Resources.General, "Decimals") & " : " & .Stellen.ToString(CI) & vbNewLine)
@@ -1177,7 +1177,7 @@ Partial Friend Class frmMethodCenter
             Dim dr As DataRow = ds2.Tables("RightTable").NewRow
             With LeftPF3Method
                 dr.Item(0) = .Number
-                dr.Item(1) = CStr(.TestName.Item(0).ToString)
+                dr.Item(1) = .TestName.Item(0).ToString
                 dr.Item(2) = .UnitIndex
                 dr.Item(3) = .Use2080
             End With
@@ -1428,7 +1428,7 @@ Partial Friend Class frmMethodCenter
         Try
             Dim dr As DataRow = ds2.Tables("RightTable").NewRow
             dr.Item(0) = Neu.Nummer
-            dr.Item(1) = CStr(Neu.Name)
+            dr.Item(1) = Neu.Name
             dr.Item(2) = Neu.UnitIndex
             dr.Item(3) = Neu.Form
             ds2.Tables("RightTable").Rows.Add(dr)
@@ -1497,7 +1497,7 @@ Partial Friend Class frmMethodCenter
             dr = ds2.Tables("RightTable").NewRow
             With LeftPF12PMethod
                 dr.Item(0) = .Nummer
-                dr.Item(1) = CStr(.Name)
+                dr.Item(1) = .Name
                 dr.Item(2) = .UnitIndex
                 dr.Item(3) = .Form
             End With
