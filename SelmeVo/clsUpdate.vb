@@ -393,7 +393,7 @@ Friend Class clsUpdate
             Me.ULog.Append(" - start CopyExe" & vbCrLf)
             MyParent.MN_Message.Hide()
             Dim ret As Integer = MyParent.My_Question_YesNo(MyParent._lang.GetLangVal("clsUpdate", "CloseApplication"))
-            If ret = 6 Then
+            If ret = DialogResult.Yes Then
                 Dim ProcFile As String = My.Resources.Resources.ProcessFile
                 If System.IO.File.Exists(ProcFile) = True Then
                     spProcess = New System.Diagnostics.Process()

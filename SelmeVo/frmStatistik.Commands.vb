@@ -26,8 +26,7 @@ Partial Friend Class frmStatistik
             If Grid1.Rows(0).Cells(1).Value.ToString <> String.Empty OrElse Grid1.Rows(0).Cells(2).Value.ToString <> String.Empty Then
                 If Anzeigen = True Then
                     Dim MyResult As Integer = MyParent.My_Question_YesNo(MyParent._lang.GetLangVal(My.Resources.frmStatistik, "Daten Loeschen"))
-                    ' 7 is the value of DialogResult.No.
-                    If MyResult = 7 Then ' NO
+                    If MyResult = DialogResult.No Then
                         Return False
                     End If
                 End If
@@ -328,8 +327,8 @@ Partial Friend Class frmStatistik
             MyParent.StartMeasurement()
 
             Try
-                ' Cuvette index 3 is accepted only when PhotometerType is 0.
-                If lstKüvette.SelectedIndex = 3 AndAlso CType(MyParent._Photometer.PhotometerType, frmDataexport.enumPhotometer) <> 0 Then ' *20160221 
+                ' Cuvette index 3 is accepted only for the D500.
+                If lstKüvette.SelectedIndex = 3 AndAlso MyParent._Photometer.PhotometerType <> frmDataexport.enumPhotometer.D500 Then ' *20160221 
                     frmDataexport.StopMeasurement()
                     MyParent.My_Error(MyParent._lang.GetLangVal(My.Resources.General, "No40mm"))
                     Exit Sub

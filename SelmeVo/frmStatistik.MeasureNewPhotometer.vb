@@ -28,8 +28,8 @@ Partial Friend Class frmStatistik
 
             MyReply = MyParent.My_Warn_Question_YesNoCancel(MyParent._lang.GetLangVal(My.Resources.frmDataexport, "MessageBox NullKuvette"))
             Select Case MyReply
-                ' Reply codes 2 and 7 (Cancel, No) end the run before calibration.
-                Case 2, 7 ' Stop or Cancel
+                ' Cancel and No end the run before calibration.
+                Case DialogResult.Cancel, DialogResult.No
                     frmDataexport.StopMeasurement()
 
                     Return False
@@ -57,7 +57,7 @@ Partial Friend Class frmStatistik
                 MyReply = MyParent.My_Warn_Question_YesNoCancel(MyParent._lang.GetLangVal(My.Resources.frmStatistik, "InsertSample") & " " & (Zeile + 1).ToString(CI))
 
                 Select Case MyReply
-                    Case 2, 7
+                    Case DialogResult.Cancel, DialogResult.No
                         frmDataexport.StopMeasurement()
 
                         Return False
