@@ -1516,8 +1516,6 @@ Friend Class clsCopyExcel
                                          ByVal ende As Integer,
                                          ByVal ste As Integer) As Boolean
 
-    Dim saveset As String = String.Empty
-
     Dim GoBack() As Integer
     Dim GoAddBack() As Integer
     Dim SheetIndex As Integer
@@ -1719,8 +1717,6 @@ Friend Class clsCopyExcel
       GoAddBack = Nothing
       GoBack = Nothing
       k_new = Nothing
-      saveset = String.Empty
-      saveset = Nothing
 
       iname.Clear()
       iname = Nothing

@@ -465,8 +465,7 @@ Friend Class clsFP100
             Me.GetPumpTime()
             Me.GetPumpInfo()
             ' Each CR-terminated line of the binfo reply becomes one element of T.
-            Dim tttt As String() = Me.ComEingang.Split(ControlChars.Cr)
-            Me.SeperatePumpInfo(tttt)
+            Me.SeperatePumpInfo(Me.ComEingang.Split(ControlChars.Cr))
         Catch ex As Exception
             WriteError("Sub ReadPumpValues", ex)
         End Try

@@ -317,14 +317,11 @@ Friend Class clsNetCDF
     Private Function CDF_Get_Version() As String
         Try
             Dim ptr As IntPtr
-            Dim Tst_Text As String = String.Empty
 
             ' The returned pointer refers to a string owned by the library. PtrToStringAnsi copies
             ' it into a managed string, and the pointer is not freed here.
             ptr = NativeMethods.nc_Inq_LibVers()
-            Dim tmpPtr As IntPtr = ptr
-            Tst_Text = Marshal.PtrToStringAnsi(tmpPtr)
-            Return Tst_Text
+            Return Marshal.PtrToStringAnsi(ptr)
         Catch ex As Exception
             WriteError("Function CDF_Get_Version", ex)
             ' Two spaces mark an unreadable version.
@@ -336,12 +333,9 @@ Friend Class clsNetCDF
     Friend Function CDF_Get_Error_Text(ErrNo As Integer) As String
         Try
             Dim ptr As IntPtr
-            Dim Tst_Text As String = String.Empty
 
             ptr = NativeMethods.nc_StrError(ErrNo)
-            Dim tmpPtr As IntPtr = ptr
-            Tst_Text = Marshal.PtrToStringAnsi(tmpPtr)
-            Return Tst_Text
+            Return Marshal.PtrToStringAnsi(ptr)
         Catch ex As Exception
             WriteError("Sub CDF_Get_Error_Text, ErrNo = " & ErrNo.ToString(CI), ex)
             Return " - error in CDF_Get_Error_Text"

@@ -1,5 +1,4 @@
 using System;
-using System.Text;
 using System.Xml;
 using System.Xml.Serialization;
 using System.Collections.Generic;
@@ -421,7 +420,6 @@ namespace Pf3Objects
 
             STX = Convert.ToChar(0x02).ToString();
             ETX = Convert.ToChar(0x03).ToString();
-            l = new List<string>();
 
             if ((_changeInDevice == eTestChangeTypes.add) || (_changeInDevice == eTestChangeTypes.update))
             {
@@ -446,12 +444,11 @@ namespace Pf3Objects
 
                         // '@' and '€' are swapped for the control characters 0x0E and 0x0F before
                         // framing, so neither appears in the command text itself.
-                        var dummy1 = _Testname[i].Trim().Replace("@", ((char)0x0E).ToString()).Replace("€", ((char)0x0F).ToString());
+                        var escapedName = _Testname[i].Trim().Replace("@", ((char)0x0E).ToString()).Replace("€", ((char)0x0F).ToString());
                         string S1a = STX + "WTN;";
                         S1a += _Number.ToString() + ";";
                         S1a += i.ToString() + ";";
-                        S1a += dummy1 + ETX;
-                        var DummyBuffe = Encoding.ASCII.GetBytes(S1a);
+                        S1a += escapedName + ETX;
                         l.Add(S1a);
                     }
                 }
