@@ -364,7 +364,7 @@ Friend Class clsDruckdokument
             Dim S9AH As Double = e.Graphics.MeasureString("TEST", Font9).Height
             Dim S10AH As Double = e.Graphics.MeasureString("TEST", Font10).Height
 
-            Dim olftx(3) As String
+            Dim FirmenZeilen(3) As String
             Dim strimg_X_Position As Int32 = 0
             Dim strimg_Y_Position As Int32 = 0
             Dim DTS As String = ""
@@ -379,15 +379,15 @@ Friend Class clsDruckdokument
             Dim bannerheigth As Int32 = CInt(CDbl(Banner.Height) / CDbl(Banner.Width) * Pwidth * MyParent._Customer.ImageSize / 100)
 
             If MyParent._Customer.Z1L <> "" Then
-                olftx(0) = MyParent._Customer.Z1L
-                olftx(1) = MyParent._Customer.Z1R
-                olftx(2) = MyParent._Customer.Z2
-                olftx(3) = MyParent._Customer.Z3
+                FirmenZeilen(0) = MyParent._Customer.Z1L
+                FirmenZeilen(1) = MyParent._Customer.Z1R
+                FirmenZeilen(2) = MyParent._Customer.Z2
+                FirmenZeilen(3) = MyParent._Customer.Z3
             Else
-                olftx(0) = MyParent._lang.GetLangVal("PR", "Firma1")
-                olftx(1) = MyParent._lang.GetLangVal("PR", "Firma2")
-                olftx(2) = MyParent._lang.GetLangVal("PR", "Firma3")
-                olftx(3) = MyParent._lang.GetLangVal(My.Resources.General, "Companyemail")
+                FirmenZeilen(0) = MyParent._lang.GetLangVal("PR", "Firma1")
+                FirmenZeilen(1) = MyParent._lang.GetLangVal("PR", "Firma2")
+                FirmenZeilen(2) = MyParent._lang.GetLangVal("PR", "Firma3")
+                FirmenZeilen(3) = MyParent._lang.GetLangVal(My.Resources.General, "Companyemail")
             End If
 
             Y = Pheight - 6 * S9AH
@@ -396,52 +396,52 @@ Friend Class clsDruckdokument
                 X = 60
             End If
             If MyParent._Customer.Position = 1 Then
-                Testbreite = e.Graphics.MeasureString(olftx(0) & "  ", Font9Bold).Width
-                Testbreite += e.Graphics.MeasureString(olftx(1), Font9).Width
+                Testbreite = e.Graphics.MeasureString(FirmenZeilen(0) & "  ", Font9Bold).Width
+                Testbreite += e.Graphics.MeasureString(FirmenZeilen(1), Font9).Width
                 Testbreite = (Pwidth - Testbreite) / 2
                 X = Testbreite
             End If
             If MyParent._Customer.Position = 2 Then
-                Testbreite = e.Graphics.MeasureString(olftx(0) & "  ", Font9Bold).Width
-                Testbreite += e.Graphics.MeasureString(olftx(1), Font9).Width
+                Testbreite = e.Graphics.MeasureString(FirmenZeilen(0) & "  ", Font9Bold).Width
+                Testbreite += e.Graphics.MeasureString(FirmenZeilen(1), Font9).Width
                 Testbreite = Pwidth - 60 - Testbreite
                 X = Testbreite
             End If
-            If DoPrint Then e.Graphics.DrawString(olftx(0), Font9Bold, Pinsel, X, Y)
-            X += e.Graphics.MeasureString(olftx(0) & "  ", Font9Bold).Width
-            If DoPrint Then e.Graphics.DrawString(olftx(1), Font9, Pinsel, X, Y)
+            If DoPrint Then e.Graphics.DrawString(FirmenZeilen(0), Font9Bold, Pinsel, X, Y)
+            X += e.Graphics.MeasureString(FirmenZeilen(0) & "  ", Font9Bold).Width
+            If DoPrint Then e.Graphics.DrawString(FirmenZeilen(1), Font9, Pinsel, X, Y)
 
             Y += 1.2 * S9AH
             If MyParent._Customer.Position = 0 Then
                 X = 60
             End If
             If MyParent._Customer.Position = 1 Then
-                Testbreite = e.Graphics.MeasureString(olftx(2), Font9).Width
+                Testbreite = e.Graphics.MeasureString(FirmenZeilen(2), Font9).Width
                 Testbreite = (Pwidth - Testbreite) / 2
                 X = Testbreite
             End If
             If MyParent._Customer.Position = 2 Then
-                Testbreite = e.Graphics.MeasureString(olftx(2), Font9).Width
+                Testbreite = e.Graphics.MeasureString(FirmenZeilen(2), Font9).Width
                 Testbreite = Pwidth - 60 - Testbreite
                 X = Testbreite
             End If
-            If DoPrint Then e.Graphics.DrawString(olftx(2), Font9, Pinsel, X, Y)
+            If DoPrint Then e.Graphics.DrawString(FirmenZeilen(2), Font9, Pinsel, X, Y)
 
             Y += 1.2 * S9AH
             If MyParent._Customer.Position = 0 Then
                 X = 60
             End If
             If MyParent._Customer.Position = 1 Then
-                Testbreite = e.Graphics.MeasureString(olftx(3), Font9BoldItalic).Width
+                Testbreite = e.Graphics.MeasureString(FirmenZeilen(3), Font9BoldItalic).Width
                 Testbreite = (Pwidth - Testbreite) / 2
                 X = Testbreite
             End If
             If MyParent._Customer.Position = 2 Then
-                Testbreite = e.Graphics.MeasureString(olftx(3), Font9BoldItalic).Width
+                Testbreite = e.Graphics.MeasureString(FirmenZeilen(3), Font9BoldItalic).Width
                 Testbreite = Pwidth - 60 - Testbreite
                 X = Testbreite
             End If
-            If DoPrint Then e.Graphics.DrawString(olftx(3), Font9BoldItalic, Pinsel, X, Y)
+            If DoPrint Then e.Graphics.DrawString(FirmenZeilen(3), Font9BoldItalic, Pinsel, X, Y)
 
             X = 60
             Y = Pheight - S10AH

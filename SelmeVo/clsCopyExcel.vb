@@ -812,9 +812,9 @@ Friend Class clsCopyExcel
 
     Dim ik As Integer = 0
 
-    Dim eone As Integer = My.Forms.frmDataexport.GetFirstTrue(IstInverse, dgv)
+    Dim ErsteZeile As Integer = My.Forms.frmDataexport.GetFirstTrue(IstInverse, dgv)
 
-    If eone = -99 Then Return False
+    If ErsteZeile = -99 Then Return False
 
     ThisThread.CurrentCulture = New System.Globalization.CultureInfo("en-US")
 
@@ -843,14 +843,14 @@ Friend Class clsCopyExcel
 
               EApp = CType(System.Runtime.InteropServices.Marshal.GetActiveObject("Excel.Application"), Excel.Application)
 
-              Dim thisws As Integer
+              Dim AnzahlTreffer As Integer
               If EApp.Workbooks.Count > 0 Then
 
-                ' Sized Count + 1 so that oiw can be indexed with the 1-based workbook numbers.
-                Dim oiw(EApp.Workbooks.Count) As Integer
-                oiw.Initialize()
+                ' Sized Count + 1 so that Treffer can be indexed with the 1-based workbook numbers.
+                Dim Treffer(EApp.Workbooks.Count) As Integer
+                Treffer.Initialize()
 
-                thisws = 0
+                AnzahlTreffer = 0
 
                 For ik = 1 To EApp.Workbooks.Count
 
@@ -875,11 +875,11 @@ Friend Class clsCopyExcel
                     ' A workbook counts as a target when A1 of its first sheet equals grid column
                     ' 0's Name or HeaderText.
                     If sname = dgv.Columns(0).Name Then
-                      oiw(ik) = 1
-                      thisws += oiw(ik)
+                      Treffer(ik) = 1
+                      AnzahlTreffer += Treffer(ik)
                     ElseIf sname = dgv.Columns(0).HeaderText Then
-                      oiw(ik) = 1
-                      thisws += oiw(ik)
+                      Treffer(ik) = 1
+                      AnzahlTreffer += Treffer(ik)
                     End If
 
                   End If 'wb.Sheets.Count > 0 Then
@@ -888,18 +888,18 @@ Friend Class clsCopyExcel
 
                 ' Only exactly one match clears BeCarefull and appends into the open workbook.
                 ' Zero or several matches show a message and fall back to a file-based export.
-                If thisws < 1 Then
+                If AnzahlTreffer < 1 Then
 
                   MyParent.My_Information(MyParent._lang.GetLangVal(My.Resources.Resources.frmOnline, "EXCELAPPOpen3"))
                   BeCarefull = True
 
                 Else
 
-                  If thisws = 1 Then
+                  If AnzahlTreffer = 1 Then
 
                     For ik = 1 To EApp.Workbooks.Count
 
-                      If oiw(ik) = 1 Then
+                      If Treffer(ik) = 1 Then
 
                         BeCarefull = False
 
@@ -912,9 +912,9 @@ Friend Class clsCopyExcel
                     MyParent.My_Information(MyParent._lang.GetLangVal(My.Resources.Resources.frmOnline, "EXCELAPPOpen4"))
                     BeCarefull = True
 
-                  End If 'thisws = 1 Then
+                  End If 'AnzahlTreffer = 1 Then
 
-                End If 'thisws < 1 Then
+                End If 'AnzahlTreffer < 1 Then
 
               Else
 
@@ -1093,7 +1093,7 @@ Friend Class clsCopyExcel
         Call WriteHeaderText(sh)
 
         ' The first exported row supplies the values for the first sheet's name.
-        rw = Me.dgv.Rows(eone)
+        rw = Me.dgv.Rows(ErsteZeile)
 
         If SortierSpalte(0) < 0 Then
 

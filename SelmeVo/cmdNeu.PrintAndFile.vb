@@ -471,91 +471,91 @@ Partial Friend Class cmdNeu
         Try
             Dim dt As DataTable = Me.dtTox
             If T.Length > 0 Then
-                Dim sah1() As String = Nothing
+                Dim Felder() As String = Nothing
 
                 ' Lines are split on Cr alone, so every line after the first starts with the Lf of
                 ' the CrLf written by ConvertTableToString. The Trim calls on each field remove
                 ' it, and the lone Lf after the final CrLf is dropped by the length check.
-                Dim sah As String() = T.Split(ControlChars.Cr)
-                If sah.GetUpperBound(0) > -1 Then
+                Dim Zeilen As String() = T.Split(ControlChars.Cr)
+                If Zeilen.GetUpperBound(0) > -1 Then
 
                     ' The header holds ten ';'-separated fields in the order ConvertTableToString
                     ' writes them. A failure here comes before dt.Rows.Clear, so the previous rows
                     ' stay in the table.
-                    sah1 = sah(0).Split(";"c)
-                    Me.lstAnzahl.SelectedIndex = CInt(sah1(0))
-                    Me.lstUnit.SelectedIndex = CInt(sah1(1))
-                    Me.lstVerfahren.SelectedIndex = CInt(sah1(2))
+                    Felder = Zeilen(0).Split(";"c)
+                    Me.lstAnzahl.SelectedIndex = CInt(Felder(0))
+                    Me.lstUnit.SelectedIndex = CInt(Felder(1))
+                    Me.lstVerfahren.SelectedIndex = CInt(Felder(2))
 
                     ' The checkbox states are held in locals that shadow the controls. The time
                     ' boxes are applied only after the rows are added, so the table is already
                     ' filled when they change. Simulation comes first: switching it swaps or
                     ' refills the table and the texts, which the file then overwrites.
-                    Dim chkMin5 As Boolean = CBool(sah1(3))
-                    Dim chkMin15 As Boolean = CBool(sah1(4))
-                    Dim chkMin30 As Boolean = CBool(sah1(5))
-                    Dim chkSimulation As Boolean = CBool(sah1(6))
+                    Dim chkMin5 As Boolean = CBool(Felder(3))
+                    Dim chkMin15 As Boolean = CBool(Felder(4))
+                    Dim chkMin30 As Boolean = CBool(Felder(5))
+                    Dim chkSimulation As Boolean = CBool(Felder(6))
                     Me.chkSimulation.Checked = chkSimulation
 
-                    Me.txtInitial.Text = sah1(7)
-                    Me.txtProbe.Text = sah1(8)
-                    Me.txtLOT.Text = sah1(9)
+                    Me.txtInitial.Text = Felder(7)
+                    Me.txtProbe.Text = Felder(8)
+                    Me.txtLOT.Text = Felder(9)
                     ' The list boxes above may have built a new table (InitializeGrid): the rows
                     ' go into the one the grid shows now.
                     dt = Me.dtTox
                     dt.Rows.Clear()
                     Dim i As Integer
-                    For i = 1 To sah.GetUpperBound(0)
+                    For i = 1 To Zeilen.GetUpperBound(0)
 
-                        sah1 = sah(i).Split(";"c)
+                        Felder = Zeilen(i).Split(";"c)
                         ' Only lines with exactly 14 fields are loaded, one per dtTox column. Any
                         ' other line is skipped without a message.
-                        If sah1.Length = 14 Then
+                        If Felder.Length = 14 Then
 
                             ' Empty numeric fields become "0" so the Val and CInt conversions
                             ' below yield 0. Fields 0, 2 and 13 are taken as they are.
-                            If sah1(1).Trim = String.Empty Then sah1(1) = "0"
-                            If sah1(3).Trim = String.Empty Then sah1(3) = "0"
-                            If sah1(4).Trim = String.Empty Then sah1(4) = "0"
-                            If sah1(5).Trim = String.Empty Then sah1(5) = "0"
-                            If sah1(6).Trim = String.Empty Then sah1(6) = "0"
-                            If sah1(7).Trim = String.Empty Then sah1(7) = "0"
-                            If sah1(8).Trim = String.Empty Then sah1(8) = "0"
-                            If sah1(9).Trim = String.Empty Then sah1(9) = "0"
-                            If sah1(10).Trim = String.Empty Then sah1(10) = "0"
-                            If sah1(11).Trim = String.Empty Then sah1(11) = "0"
-                            If sah1(12).Trim = String.Empty Then sah1(12) = "0"
+                            If Felder(1).Trim = String.Empty Then Felder(1) = "0"
+                            If Felder(3).Trim = String.Empty Then Felder(3) = "0"
+                            If Felder(4).Trim = String.Empty Then Felder(4) = "0"
+                            If Felder(5).Trim = String.Empty Then Felder(5) = "0"
+                            If Felder(6).Trim = String.Empty Then Felder(6) = "0"
+                            If Felder(7).Trim = String.Empty Then Felder(7) = "0"
+                            If Felder(8).Trim = String.Empty Then Felder(8) = "0"
+                            If Felder(9).Trim = String.Empty Then Felder(9) = "0"
+                            If Felder(10).Trim = String.Empty Then Felder(10) = "0"
+                            If Felder(11).Trim = String.Empty Then Felder(11) = "0"
+                            If Felder(12).Trim = String.Empty Then Felder(12) = "0"
 
 
                             ' Val reads only '.' as decimal separator whatever the culture. A
                             ' value such as "0,85" saved under a comma culture must become "0.85"
                             ' here, or Val would stop at the comma and load 0.
-                            sah1(1) = sah1(1).Replace(",", ".")
-                            sah1(7) = sah1(7).Replace(",", ".")
-                            sah1(8) = sah1(8).Replace(",", ".")
-                            sah1(9) = sah1(9).Replace(",", ".")
-                            sah1(10) = sah1(10).Replace(",", ".")
-                            sah1(11) = sah1(11).Replace(",", ".")
-                            sah1(12) = sah1(12).Replace(",", ".")
+                            Felder(1) = Felder(1).Replace(",", ".")
+                            Felder(7) = Felder(7).Replace(",", ".")
+                            Felder(8) = Felder(8).Replace(",", ".")
+                            Felder(9) = Felder(9).Replace(",", ".")
+                            Felder(10) = Felder(10).Replace(",", ".")
+                            Felder(11) = Felder(11).Replace(",", ".")
+                            Felder(12) = Felder(12).Replace(",", ".")
 
                             Dim rnew As DataRow = dt.NewRow
-                            rnew(0) = sah1(0).Trim
-                            rnew(1) = Val(sah1(1).Trim)
-                            rnew(2) = sah1(2).Trim
-                            rnew(3) = CInt(Val(sah1(3).Trim))
-                            rnew(4) = CInt(Val(sah1(4).Trim))
-                            rnew(5) = CInt(Val(sah1(5).Trim))
-                            rnew(6) = CInt(Val(sah1(6).Trim))
-                            rnew(7) = Val(sah1(7).Trim)
-                            rnew(8) = Val(sah1(8).Trim)
-                            rnew(9) = Val(sah1(9).Trim)
-                            rnew(10) = Val(sah1(10).Trim)
-                            rnew(11) = Val(sah1(11).Trim)
-                            rnew(12) = Val(sah1(12).Trim)
+                            rnew(0) = Felder(0).Trim
+                            rnew(1) = Val(Felder(1).Trim)
+                            rnew(2) = Felder(2).Trim
+                            rnew(3) = CInt(Val(Felder(3).Trim))
+                            rnew(4) = CInt(Val(Felder(4).Trim))
+                            rnew(5) = CInt(Val(Felder(5).Trim))
+                            rnew(6) = CInt(Val(Felder(6).Trim))
+                            rnew(7) = Val(Felder(7).Trim)
+                            rnew(8) = Val(Felder(8).Trim)
+                            rnew(9) = Val(Felder(9).Trim)
+                            rnew(10) = Val(Felder(10).Trim)
+                            rnew(11) = Val(Felder(11).Trim)
+                            rnew(12) = Val(Felder(12).Trim)
                             ' With exactly 14 fields the second test always holds. The flag in
                             ' field 13 is only stored when dtTox has that column.
-                            If dtTox.Columns.Count > 13 AndAlso sah1.GetUpperBound(0) > 12 Then
-                                rnew(13) = CBool(sah1(13).Trim)
+                            If dtTox.Columns.Count > 13 AndAlso Felder.GetUpperBound(0) > 12 Then
+                                rnew(13) = CBool(Felder(13).Trim)
                             End If
                             dt.Rows.Add(rnew)
 

@@ -582,8 +582,8 @@ Partial Friend Class cmdNeu
     Private Function GetProzentKonz(RowIndex As Integer) As Double
 
         Try
-            Dim Cdecrit As Double = CDbl(dtTox.Rows(RowIndex)(My.Resources.Dilution))
-            Dim pProz As Double = 100.0 * Cdecrit
+            Dim Verduennung As Double = CDbl(dtTox.Rows(RowIndex)(My.Resources.Dilution))
+            Dim pProz As Double = 100.0 * Verduennung
             ' Percent of the initial value, e.g. Dilution 25 with InitialValue 50 gives 50. An
             ' InitialValue of 0 yields infinity or NaN, not an exception.
             Return pProz / InitialValue

@@ -14,8 +14,8 @@ Partial Friend Class frmStatistik
         Dim Rec As New Rectangle
         Dim Einheit As String = Me.MyParent._lang.GetLangVal(My.Resources.frmStatistik, "ShortExt")
 
-        Dim links_y As Double()
-        Dim przsprint As Boolean = False
+        Dim StartXY As Double()
+        Dim TabelleGehtWeiter As Boolean = False
         Dim x As Integer = 0
         Dim c1 As String = String.Empty
         Dim c2 As String = String.Empty
@@ -44,12 +44,12 @@ Partial Friend Class frmStatistik
             ' the printed labels use it. The form language is restored after the Try block.
             MyParent.SetProtocolLanguage()
 
-            Dim derZeilenWert As Integer = 2
+            Dim AnzahlSeiten As Integer = 2
             ' The value handed to PreparePrintA rises from 2 to 3 once there are more than 24
             ' points. That is the same count at which the values table spills onto a third
             ' page.
             If Me.Messpunkte > 24 Then
-                derZeilenWert = 3
+                AnzahlSeiten = 3
             End If
 
             ' Only the heights of the 16 pt and 12 pt fonts are needed, so those fonts are
@@ -81,13 +81,13 @@ Partial Friend Class frmStatistik
                                 If Me.MyParent.Use_GUID Then
                                     ' Both PreparePrintA overloads return the start X in slot
                                     ' 0 and the start Y in slot 1.
-                                    links_y = Me.MyParent.PreparePrintA(Me.PrintDocument1, e, "Standard Test", String.Empty, Me.Seite, derZeilenWert, Me.MyParent._lang.GetLangVal(My.Resources.PrintSM, "Title"), True)
+                                    StartXY = Me.MyParent.PreparePrintA(Me.PrintDocument1, e, "Standard Test", String.Empty, Me.Seite, AnzahlSeiten, Me.MyParent._lang.GetLangVal(My.Resources.PrintSM, "Title"), True)
                                 Else
-                                    links_y = Me.MyParent.PreparePrintA(Me.PrintDocument1, e, String.Empty, Me.Seite, derZeilenWert, Me.MyParent._lang.GetLangVal(My.Resources.PrintSM, "Title"), True, False)
+                                    StartXY = Me.MyParent.PreparePrintA(Me.PrintDocument1, e, String.Empty, Me.Seite, AnzahlSeiten, Me.MyParent._lang.GetLangVal(My.Resources.PrintSM, "Title"), True, False)
                                 End If
 
-                                X0 = links_y(0)
-                                Y0 = links_y(1)
+                                X0 = StartXY(0)
+                                Y0 = StartXY(1)
                                 X0 = 560
                                 Using at As New Font(My.Resources.Arial, 9, FontStyle.Regular)
                                     sNumb = Me.Ersteller.CreationDate & "   " & Me.Ersteller.CreationTime
@@ -331,17 +331,17 @@ Partial Friend Class frmStatistik
 
 
                             If Me.Seite > 1 Then
-                                przsprint = False
+                                TabelleGehtWeiter = False
 
                                 If Me.MyParent.Use_GUID Then
-                                    links_y = Me.MyParent.PreparePrintA(Me.PrintDocument1, e, "Standard Test", String.Empty, Me.Seite, derZeilenWert, "@@@@@", True)
+                                    StartXY = Me.MyParent.PreparePrintA(Me.PrintDocument1, e, "Standard Test", String.Empty, Me.Seite, AnzahlSeiten, "@@@@@", True)
                                 Else
-                                    links_y = Me.MyParent.PreparePrintA(Me.PrintDocument1, e, String.Empty, Me.Seite, derZeilenWert, "@@@@@", True, False)
+                                    StartXY = Me.MyParent.PreparePrintA(Me.PrintDocument1, e, String.Empty, Me.Seite, AnzahlSeiten, "@@@@@", True, False)
                                 End If
 
                                 ' Later pages take X from PreparePrintA but start Y at a fixed
                                 ' 150.
-                                X0 = links_y(0)
+                                X0 = StartXY(0)
                                 Y0 = 150
                                 Dim sScreeningValue As String = String.Empty
                                 ' lstAlpha index maps to the confidence level shown in the
@@ -443,7 +443,7 @@ Partial Friend Class frmStatistik
                                 x = 0
                                 c1 = String.Empty
                                 c2 = String.Empty
-                                przsprint = False
+                                TabelleGehtWeiter = False
                                 ' The loop resumes at StartIndex, so StartIndex must point at
                                 ' the first row when page 2 is printed. Row numbers on paper
                                 ' are 1-based (x + 1), while dt rows and Outlier are 0-based.
@@ -478,7 +478,7 @@ Partial Friend Class frmStatistik
                                     ' carries only the heading, column titles and legend.
                                     If x = 24 Then
                                         Me.StartIndex = 25
-                                        przsprint = True
+                                        TabelleGehtWeiter = True
                                         Exit For
                                     End If
                                 Next
@@ -689,7 +689,7 @@ Partial Friend Class frmStatistik
 
                                 ' More pages are requested only when the table broke at row
                                 ' index 24. Otherwise this page ends the job.
-                                If przsprint Then e.HasMorePages = True Else e.HasMorePages = False
+                                If TabelleGehtWeiter Then e.HasMorePages = True Else e.HasMorePages = False
 
                             End If
 
@@ -718,9 +718,9 @@ Partial Friend Class frmStatistik
             c3 = Nothing
             sNumb = Nothing
 
-            links_y = Nothing
-            links_y = Nothing
-            przsprint = Nothing
+            StartXY = Nothing
+            StartXY = Nothing
+            TabelleGehtWeiter = Nothing
             x = Nothing
             Y0 = Nothing
             X0 = Nothing
