@@ -441,22 +441,22 @@ Friend Class Shell32ZipOnly
 #Region "IShellDispatch"
     <ComImport(), Guid("D8F015C0-C278-11CE-A49E-444553540000"), TypeLibType(TypeLibTypeFlags.FOleAutomation), InterfaceType(ComInterfaceType.InterfaceIsDual)> _
     Friend Interface IShellDispatch
-        ReadOnly Property Dummi1() As Object
-        ReadOnly Property Dummi2() As Object
+        ReadOnly Property Application() As Object
+        ReadOnly Property Parent() As Object
         Function [NameSpace](ByVal vDir As Object) As Shell32ZipOnly.IShellFolder
     End Interface 'IShellDispatch
 #End Region
 #Region "IShellFolder"
     <ComImport(), Guid("BBCBDE60-C3FF-11CE-8350-444553540000"), TypeLibType(TypeLibTypeFlags.FDual Or TypeLibTypeFlags.FDispatchable), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)> _
     Friend Interface IShellFolder
-        <DispId(1610743809)> ReadOnly Property Dummi1() As Object
-        <DispId(1610743810)> ReadOnly Property Dummi2() As Object
+        <DispId(1610743809)> ReadOnly Property Application() As Object
+        <DispId(1610743810)> ReadOnly Property Parent() As Object
         <DispId(1610743811)> ReadOnly Property [ParentFolder]() As Shell32ZipOnly.IShellFolder
         <DispId(0)> ReadOnly Property [Title]() As String
         <DispId(1610743816)> Sub CopyHere(<[In]()> ByVal vItem As Object, <[In]()> Optional ByVal vOptions As Object = Nothing)
-        <DispId(1610743817)> Function Dummi3(ByVal vItem As Object, ByVal iColumn As Integer) As String
+        <DispId(1610743817)> Function GetDetailsOf(ByVal vItem As Object, ByVal iColumn As Integer) As String
         <DispId(1610743815)> Sub MoveHere(ByVal vItem As Object, ByVal vOptions As Object)
-        <DispId(1610743814)> Sub Dummi4(ByVal bName As String, ByVal vOptions As Object)
+        <DispId(1610743814)> Sub NewFolder(ByVal bName As String, ByVal vOptions As Object)
         <DispId(1610743812)> Function Items() As Object
     End Interface 'IShellFolder
 #End Region

@@ -19,13 +19,13 @@ Friend Class ShellApplication
         Return New ShellFolder(CStr(vDir))
     End Function
 
-    Public ReadOnly Property Dummi1 As Object Implements Shell32ZipOnly.IShellDispatch.Dummi1
+    Public ReadOnly Property Application As Object Implements Shell32ZipOnly.IShellDispatch.Application
         Get
             Throw New NotSupportedException()
         End Get
     End Property
 
-    Public ReadOnly Property Dummi2 As Object Implements Shell32ZipOnly.IShellDispatch.Dummi2
+    Public ReadOnly Property Parent As Object Implements Shell32ZipOnly.IShellDispatch.Parent
         Get
             Throw New NotSupportedException()
         End Get
@@ -51,13 +51,13 @@ Friend Class ShellFolder
         ZipFile.ExtractToDirectory(DirectCast(vItem, ShellFolder).Pfad, Pfad)
     End Sub
 
-    Public ReadOnly Property Dummi1 As Object Implements Shell32ZipOnly.IShellFolder.Dummi1
+    Public ReadOnly Property Application As Object Implements Shell32ZipOnly.IShellFolder.Application
         Get
             Throw New NotSupportedException()
         End Get
     End Property
 
-    Public ReadOnly Property Dummi2 As Object Implements Shell32ZipOnly.IShellFolder.Dummi2
+    Public ReadOnly Property Parent As Object Implements Shell32ZipOnly.IShellFolder.Parent
         Get
             Throw New NotSupportedException()
         End Get
@@ -75,7 +75,7 @@ Friend Class ShellFolder
         End Get
     End Property
 
-    Public Function Dummi3(ByVal vItem As Object, ByVal iColumn As Integer) As String Implements Shell32ZipOnly.IShellFolder.Dummi3
+    Public Function GetDetailsOf(ByVal vItem As Object, ByVal iColumn As Integer) As String Implements Shell32ZipOnly.IShellFolder.GetDetailsOf
         Throw New NotSupportedException()
     End Function
 
@@ -83,7 +83,7 @@ Friend Class ShellFolder
         Throw New NotSupportedException()
     End Sub
 
-    Public Sub Dummi4(ByVal bName As String, ByVal vOptions As Object) Implements Shell32ZipOnly.IShellFolder.Dummi4
+    Public Sub NewFolder(ByVal bName As String, ByVal vOptions As Object) Implements Shell32ZipOnly.IShellFolder.NewFolder
         Throw New NotSupportedException()
     End Sub
 End Class
