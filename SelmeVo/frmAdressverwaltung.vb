@@ -762,11 +762,11 @@ Friend Class frmAdressverwaltung
             Call DrawString()
             ' This value is the drawn logo width: the preview width times the slider percentage,
             ' e.g. 522 * 50 / 100 = 261.
-            Dim lngHeight As Integer = CInt(Pic.Image.Width * TrackBar1.Value / 100)
+            Dim LogoBreite As Integer = CInt(Pic.Image.Width * TrackBar1.Value / 100)
             ' This value is the drawn logo height: the preview width scaled by the slider, times
             ' the logo's height-to-width ratio. Example: a 522 px preview, slider at 50 and a 1000
             ' x 200 logo give 200 / 1000 * 522 * 50 / 100 = 52.2, rounded to 52.
-            Dim lngWidth As Integer = CInt(MyParent._Customer.Image.Height / MyParent._Customer.Image.Width * Pic.Image.Width * TrackBar1.Value / 100)
+            Dim LogoHoehe As Integer = CInt(MyParent._Customer.Image.Height / MyParent._Customer.Image.Width * Pic.Image.Width * TrackBar1.Value / 100)
             Dim X As Integer = 0
             Dim Y As Integer = 0
             'Links
@@ -777,19 +777,19 @@ Friend Class frmAdressverwaltung
             'Zentriert
             If rbtImgCenter.Checked Then
                 ' CInt rounds half to even: (522 - 261) / 2 = 130.5 becomes 130.
-                X = CInt((Pic.Image.Width - lngHeight) / 2)
+                X = CInt((Pic.Image.Width - LogoBreite) / 2)
                 Y = 0
             End If
             'Rechts
             If rbtImgRight.Checked Then
-                X = Pic.Image.Width - lngHeight
+                X = Pic.Image.Width - LogoBreite
                 Y = 0
             End If
             If rbtImgPage.Checked Then
                 X = 0
                 Y = 0
             End If
-            Dim rect As New Rectangle(X, Y, lngHeight, lngWidth)
+            Dim rect As New Rectangle(X, Y, LogoBreite, LogoHoehe)
             Call ScaleImage(btgr, MyParent._Customer.Image, rect)
         Catch ex As Exception
             Call WriteError("Sub DrawImage", ex)

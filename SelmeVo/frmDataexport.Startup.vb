@@ -17,7 +17,7 @@ Partial Friend Class frmDataexport
 		InitializeComponent()
 		' Add any initialization after the InitializeComponent() call.
 		Try
-			' The user is read in the constructor because Form1_Load reads _MNUser.IsStaff before
+			' The user is read in the constructor because frmDataexport_Load reads _MNUser.IsStaff before
 			' any other setup.
 			_Version = New clsDataProductVersion()
 			_Schreibrechte = New clsSchreibrechte()
@@ -83,7 +83,7 @@ Partial Friend Class frmDataexport
 		End Try
 	End Sub
 
-	Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+	Private Sub frmDataexport_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 		Me.Width = 1100
 		Me.Height = 820
 		Dim NoAccessRightsToProgramFiles As Boolean = True
