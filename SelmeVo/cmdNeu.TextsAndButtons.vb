@@ -30,7 +30,7 @@ Partial Friend Class cmdNeu
                 MyParent._lang.GetLangVal(My.Resources.frmStatistik, "SaveToFile"))
             ToolTip1.SetToolTip(cmdLoad, _
                 MyParent._lang.GetLangVal(My.Resources.frmStatistik, "LoadFromFile"))
-            ToolTip1.SetToolTip(cmdClear, _
+            ToolTip1.SetToolTip(chkPrintValues, _
                 MyParent._lang.GetLangVal(My.Resources.frmLumi, "chkPrintValues2"))
             lstUnit.Text = MyParent._lang.GetLangVal(My.Resources.XML_Photometer, _
                 "Einheit")
@@ -353,13 +353,13 @@ Partial Friend Class cmdNeu
         Try
             If Me.IsDisposed OrElse MyParent Is Nothing Then _
                 Return
-            ' The button stays disabled during the read to block a second click. It is enabled
-            ' again only at the end of a read that completes without an exception.
-            cmdLesen.Enabled = False
             If lstVerfahren.SelectedIndex < 0 Then
                 MyParent.SetControlRed(lstVerfahren, String.Empty)
                 Return
             End If
+            ' The button stays disabled during the read to block a second click. It is enabled
+            ' again only at the end of a read that completes without an exception.
+            cmdLesen.Enabled = False
             Dim strAnswer As StringBuilder
             cmdAbbrechen.Visible = True
             ' 10000 is only the initial capacity, so longer answers still fit.

@@ -188,6 +188,12 @@ Public Class LumiTests
                                                Liste = Raster.Rows.Count & " x " & Raster.Columns.Cast(Of DataGridViewColumn).Count(Function(c) c.Visible)
                                                CType(f.Controls.Find("cmdOK", True)(0), Button).PerformClick()
                                            End Sub
+            ' Without a method the read does not start, and the button stays usable.
+            Dim Verfahren As Integer = L.lstVerfahren.SelectedIndex
+            L.lstVerfahren.SelectedIndex = -1
+            L.cmdLesen.PerformClick()
+            Assert.True(L.cmdLesen.Enabled)
+            L.lstVerfahren.SelectedIndex = Verfahren
             Answers.Enqueue(DialogResult.Yes)
             ' The read runs until the user stops it.
             SpäterKlicken(L.cmdAbbrechen, 100)
