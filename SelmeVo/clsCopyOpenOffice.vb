@@ -376,7 +376,7 @@ Friend Class clsCopyOpenOffice
 
             For i = sta To ende Step ste
                 If IstInverse Then
-                    y = sta - i + n
+                    y = sta - i - n
                 Else
                     ' n counts rows skipped as invalid so far, so in forward order valid rows are
                     ' packed without gaps. With rows 0 and 2 valid and row 1 invalid, row 2 gets y
@@ -503,9 +503,12 @@ Friend Class clsCopyOpenOffice
                     SheetIndex = SheetTag(ActualSortValue)
                     'Gibt es den Tabulator? Nein: NIcht da: Dann ist es der erste Einrtag, zähler auf 1 und LastRow = GetLastOORow() setzen.
                     'Ja: Zähler Höher setzen und neue Zeile Einfügen.
-                    CurrentRows(SheetIndex) += 1
+                    ' GetLastOORow gives the first empty row plus one, so the row written below is
+                    ' the first empty one.
                     If CurrentRows(SheetIndex) = 0 Then
-                        CurrentRows(SheetIndex) = GetLastOORow()
+                        CurrentRows(SheetIndex) = GetLastOORow() - 2
+                    Else
+                        CurrentRows(SheetIndex) += 1
                     End If
 
                     ExCellString = "A" & (CurrentRows(SheetIndex) - LastRows(SheetIndex)).ToString(CI)
@@ -515,10 +518,10 @@ Friend Class clsCopyOpenOffice
                             If h <> 10 Then
                                 x = h
                                 If h > 10 Then x -= 1
-                                ' The row number is rows counted for this sheet minus skipped
-                                ' rows, plus one. With a single sheet the first valid row has
-                                ' CurrentRows 1 and LastRows 0, so it lands in row 2.
-                                ExCellString = (frmDataexport.GetCellString(x) & (CurrentRows(SheetIndex) - LastRows(SheetIndex) + 1).ToString(CI)).Trim
+                                ' The row number is rows counted for this sheet plus one. A
+                                ' new sheet's first valid row has CurrentRows 2, so it lands in
+                                ' row 3.
+                                ExCellString = (frmDataexport.GetCellString(x) & (CurrentRows(SheetIndex) + 1).ToString(CI)).Trim
                                 'Und die Daten der Zellen:
                                 If dgv.Columns(h).ValueType.Equals(Type.GetType("System.String")) Then
                                     If dgv.Rows(i).Cells(h).Value IsNot DBNull.Value Then
