@@ -153,7 +153,7 @@ Friend Class clsCopySemikolon
             Dim sb As New StringBuilder(50000)
             Dim strZeile As String = String.Empty
             For c As Integer = 0 To ExTable.Columns.Count - 1
-                sb.Append(ExTable.Columns(c).ColumnName.ToString.Trim & ";")
+                If Not (ExTable.Columns(c).ColumnName = "deleted") Then sb.Append(ExTable.Columns(c).ColumnName.ToString.Trim & ";")
             Next c
             ' This drops the trailing separator. Column names "A" and "B" give "A;B;", which
             ' becomes "A;B" plus CRLF.
@@ -246,9 +246,9 @@ Friend Class clsCopySemikolon
     Private Sub MoveFile()
         Try
             Dim Schiebemich As String = Save_To_File & ".old"
-            ' File.Copy does not overwrite. If "data.csv.old" already exists, it throws and
-            ' "data.csv" is not deleted.
-            IO.File.Copy(Save_To_File, Schiebemich)
+            ' An existing "data.csv.old" is replaced by the copy before "data.csv" is
+            ' deleted.
+            IO.File.Copy(Save_To_File, Schiebemich, True)
             IO.File.Delete(Save_To_File)
         Catch ex As Exception
             WriteError("Sub MoveFile, Speicherort = " & Save_To_File, ex)

@@ -93,6 +93,15 @@ Public Class OnlineTests
         Assert.Equal(String.Join(";", Namen), Zeilen(0))
         Assert.StartsWith(Satz1 & ";True;" & Haupt._MNUser.User_Name & ";", Zeilen(1))
         Assert.StartsWith("3;Nitrat;", Zeilen(2))
+        ' Each new export keeps the one before it as ".old".
+        For Each Senden As Boolean In {True, False}
+            w.DataGrid.CurrentCell = w.DataGrid.Rows(1).Cells(10)
+            w.DataGrid.Rows(1).Cells(10).Value = Senden
+            Files.Enqueue(Txt)
+            w.btnText.PerformClick()
+        Next
+        Assert.Equal(4, File.ReadAllLines(Txt & ".old").Length)
+        Assert.Equal(3, File.ReadAllLines(Txt).Length)
 
         Dim ds As New DataSet
         ds.ReadXml(Xml)
