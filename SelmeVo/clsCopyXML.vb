@@ -157,6 +157,7 @@ Friend Class clsCopyXML
                 aRow = dgv.Rows.Count - 1
             End If
 
+            Dim Zeitname As String = "A_" & Format(Date.Now, My.Resources.Resources.DF)
             For r As Integer = row To aRow Step Inverse
                 Dim Tabellenname As String = String.Empty
                 ' Sort values are joined with "_". For example, values "X" and "Y" in columns 2
@@ -172,9 +173,9 @@ Friend Class clsCopyXML
                     End If
                 Next s
                 If Tabellenname = String.Empty Then
-                    ' Without sort columns, the name comes from the current time. It is built
-                    ' again for each row, so rows can be split across tables.
-                    Tabellenname = "A_" & Format(Date.Now, My.Resources.Resources.DF)
+                    ' Without sort columns, the name comes from the time the export started. It is
+                    ' built once, so all such rows go to the same table.
+                    Tabellenname = Zeitname
                 End If
                 Tabellenname = MyParent.CheckTabname(Tabellenname)
 
@@ -212,6 +213,8 @@ Friend Class clsCopyXML
             rtc = True
         Catch ex As Exception
             WriteError("Function CopyGridToXML, Pfad = " & Pfad, ex)
+            System.Windows.Forms.Application.UseWaitCursor() = False
+            MyParent.ToolStripProgressBar1.Visible = False
         End Try
         MyParent.StatusStrip1.Refresh()
         Return rtc
