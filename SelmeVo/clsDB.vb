@@ -445,6 +445,7 @@ Friend Class clsDB
             Dim e2 As String = ex.ToString
             ' The failure message carries the full exception text back to the caller. This path
             ' does not log it.
+            If Me.sqlConnect IsNot Nothing Then Me.sqlConnect.Close()
             Return "Data table not saved in SQL-Server database:" & ControlChars.NewLine & e2
         End Try
         Me.sqlConnect.Close()
@@ -478,6 +479,7 @@ Friend Class clsDB
         Catch ex As Exception
             Dim e2 As String = ex.ToString
             Call Me.WriteError("Function SaveSQLServerRow(I)", ex)
+            If Me.oleConnect IsNot Nothing Then Me.oleConnect.Close()
             Return "Data table not saved in OLE database:" & ControlChars.NewLine & e2
         End Try
         Me.oleConnect.Close()
@@ -509,6 +511,7 @@ Friend Class clsDB
         Catch ex As Exception
             Dim e2 As String = ex.ToString
             Call Me.WriteError("Function SaveODBCRow(I)", ex)
+            If Me.odbcConnect IsNot Nothing Then Me.odbcConnect.Close()
             Return "Data table not saved in ODBC database:" & ControlChars.NewLine & e2
         End Try
         Me.odbcConnect.Close()
