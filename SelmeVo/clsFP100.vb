@@ -276,6 +276,8 @@ Friend Class clsFP100
 
             If Me.Is_Connected Then
                 Me.ReadPumpValues()
+            ElseIf Com1 IsNot Nothing AndAlso Com1.IsOpen Then
+                Com1.Close()
             End If
 
         Catch ex As Exception
