@@ -212,9 +212,10 @@ Friend Class clsNetCDF
                 helptext.Append(ChrW(ausgabe(i)))
             Next
         Catch ex As Exception
+            WriteError("Function CDF_GetAttText, VID = " & VID.ToString(CI) & ", AttName = " & AttName & ", Error = " & CDF_Get_Error_Text(error_status), ex)
         End Try
-        ' Exceptions above are swallowed. The caller gets whatever text was collected, with
-        ' surrounding blanks trimmed.
+        ' Exceptions above go to the parent's error handler and are not rethrown. The caller gets
+        ' whatever text was collected, with surrounding blanks trimmed.
         Return helptext.ToString.Trim
     End Function
 
