@@ -27,9 +27,10 @@ Friend Class clsOpenOffice
     ''' </summary>
     Private OriginalCulture As System.Globalization.CultureInfo = ThisThread.CurrentCulture
     ''' <summary>
-    ''' Expects a name like "de-DE", which gives Land "DE" and Sprache "de".
+    ''' Expects a name like "de-DE", which gives Land "DE" and Sprache "de". A shorter name gives an
+    ''' empty Land.
     ''' </summary>
-    Private Land As String = OriginalCulture.Name.Substring(3)
+    Private Land As String = If(OriginalCulture.Name.Length > 3, OriginalCulture.Name.Substring(3), String.Empty)
     Private Sprache As String = OriginalCulture.TwoLetterISOLanguageName
     Private CI As System.Globalization.CultureInfo = System.Globalization.CultureInfo.InvariantCulture
 
@@ -176,8 +177,10 @@ Friend Class clsOpenOffice
             Me.xCell = Me.xSheet.getCellRangeByName(Name).getCellByPosition(0, 0)
             Me.xCellText = CType(Me.xCell, XText)
             Me.xTextCursor = Me.xCellText.createTextCursor
-            ' False means the inserted text does not replace the cursor's selection.
-            Me.xCellText.insertString(xTextCursor, Value, False)
+            Me.xTextCursor.gotoStart(False)
+            Me.xTextCursor.gotoEnd(True)
+            ' True means the inserted text replaces the cursor's selection.
+            Me.xCellText.insertString(xTextCursor, Value, True)
         Catch ex As Exception
             WriteError("Sub SetCellText, Name = " & Name & ", Value = " & Value.ToString, ex)
         End Try

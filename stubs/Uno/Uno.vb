@@ -133,6 +133,8 @@ End Namespace
 
 Namespace unoidl.com.sun.star.text
     Public Interface XTextCursor
+        Sub gotoStart(ByVal bExpand As Boolean)
+        Sub gotoEnd(ByVal bExpand As Boolean)
     End Interface
     Public Interface XText
         Function createTextCursor() As XTextCursor
@@ -497,6 +499,19 @@ Namespace uno.util
         Implements Global.unoidl.com.sun.star.text.XTextCursor
         ''' <summary>Character position in the cell text; a new cursor stands at the start.</summary>
         Friend Position As Integer
+        ''' <summary>The other end of the selection; it equals Position when nothing is selected.</summary>
+        Friend Anchor As Integer
+
+        Public Sub gotoStart(ByVal bExpand As Boolean) Implements Global.unoidl.com.sun.star.text.XTextCursor.gotoStart
+            Position = 0
+            If Not bExpand Then Anchor = Position
+        End Sub
+
+        ''' <summary>The end is past any text; insertString clamps it to the cell text's length.</summary>
+        Public Sub gotoEnd(ByVal bExpand As Boolean) Implements Global.unoidl.com.sun.star.text.XTextCursor.gotoEnd
+            Position = Integer.MaxValue
+            If Not bExpand Then Anchor = Position
+        End Sub
     End Class
 
     Friend Class CellObj
@@ -516,13 +531,20 @@ Namespace uno.util
             Return New TextCursorObj()
         End Function
 
-        ''' <summary>Inserts at the cursor and moves the cursor behind the inserted text; the cell becomes a text cell (empty text empties it).</summary>
+        ''' <summary>Inserts at the cursor, replacing its selection when bAbsorb is set, and moves the cursor behind the
+        ''' inserted text; the cell becomes a text cell (empty text empties it).</summary>
         Public Sub insertString(ByVal xRange As Global.unoidl.com.sun.star.text.XTextCursor, ByVal aString As String, ByVal bAbsorb As Boolean) Implements Global.unoidl.com.sun.star.text.XText.insertString
             Dim cur As TextCursorObj = DirectCast(xRange, TextCursorObj)
             Dim s As String = getString()
             Dim pos As Integer = Math.Min(cur.Position, s.Length)
+            If bAbsorb Then
+                Dim other As Integer = Math.Min(cur.Anchor, s.Length)
+                s = s.Remove(Math.Min(pos, other), Math.Abs(pos - other))
+                pos = Math.Min(pos, other)
+            End If
             s = s.Insert(pos, If(aString, String.Empty))
             cur.Position = pos + If(aString, String.Empty).Length
+            cur.Anchor = cur.Position
             Dim data As CellData = Sheet.GetData(C1, R1, True)
             data.HasValue = False
             data.Text = If(s.Length = 0, Nothing, s)
