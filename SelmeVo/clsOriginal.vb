@@ -365,6 +365,7 @@ Friend Class clsOriginal
                     MyParent.My_Error(MyParent._lang.GetLangVal("clsOriginal", "WrongFile"))
                     MyParent._Writer.Save_Message = " --- tried to open file " & OFile & ", this is not an original file!"
                     Fehler = True
+                    CDF.CDF_Close()
                     Exit Sub
                 End If
                 DimId(1) = CInt(CDF.CDF_GetDimID("_field_count"))
@@ -438,6 +439,7 @@ Friend Class clsOriginal
                             ' in quarantine. The outer Catch then reports OpenErr and sets Fehler.
                             System.IO.File.Copy(OFile, Origin_Rev & "\" & FileName)
                             MyParent._Writer.Save_Message = "   --- software security is set to 'high', move file " & OFile & " to quarantine folder " & Origin_Rev & "\" & FileName
+                            CDF.CDF_Close()
                             Try
                                 System.IO.File.Delete(OFile)
                                 MyParent._Writer.Save_Message = "   --- " & OFile & " deleted"
@@ -507,6 +509,10 @@ Friend Class clsOriginal
             Fehler = True
             ClearValues()
             Me.OInhalt = String.Empty
+        Finally
+            If File.Exists(File_to_load) Then
+                File.Delete(File_to_load)
+            End If
         End Try
     End Sub
 
@@ -565,7 +571,7 @@ Friend Class clsOriginal
                     Do
                         Buchst = Asc(Inhalt.Substring(0, 1))
                         If Buchst < 30 Then Inhalt = Inhalt.Substring(1)
-                        If Buchst > 30 Then Exit Do
+                        If Buchst >= 30 Then Exit Do
                     Loop
                     Inhalt = Inhalt.Trim()
                     If Inhalt.Substring(Inhalt.Length - 2, 2) <> ControlChars.CrLf Then Inhalt &= ControlChars.CrLf
@@ -590,7 +596,7 @@ Friend Class clsOriginal
                 Do
                     Buchst = Asc(Inhalt.Substring(0, 1))
                     If Buchst < 30 Then Inhalt = Inhalt.Substring(1)
-                    If Buchst > 30 Then Exit Do
+                    If Buchst >= 30 Then Exit Do
                 Loop
                 Inhalt = Inhalt.Trim()
                 If Inhalt.Substring(Inhalt.Length - 2, 2) <> ControlChars.CrLf Then Inhalt &= ControlChars.CrLf
