@@ -139,6 +139,7 @@ Friend Class clsRegistry
             Next
 
 
+            Schluessel.Close()
             Schluessel = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software")
 
             AppListe = Schluessel.GetSubKeyNames()
@@ -173,6 +174,7 @@ Friend Class clsRegistry
                 ' This is a case-sensitive match anywhere in the subkey name.
                 If (AppList1.Item(i).IndexOf("The Document Foundation") > -1) Then
 
+                    Schluessel.Close()
                     Schluessel = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\" & AppList1.Item(i).Trim())
 
                     Dim AppVersions As String() = Schluessel.GetSubKeyNames()
@@ -188,6 +190,7 @@ Friend Class clsRegistry
 
                 If (AppList2.Item(i).IndexOf("The Document Foundation") > -1) Then
 
+                    Schluessel.Close()
                     Schluessel = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\" & AppList2.Item(i).Trim())
 
                     Dim AppVersions As String() = Schluessel.GetSubKeyNames()
