@@ -327,7 +327,7 @@ Friend Class clsRegression
     ''' </summary>
     Private Sub WriteError(Caller As String, ByRef e As Exception) Implements IMN_ALL.WriteError
         Try
-            Dim ErrorString As String = My.Resources.Klasse & Me.GetType.Name & My.Resources.Komma & Caller & vbNewLine & e.ToString
+            Dim ErrorString As String = My.Resources.Klasse & Me.GetType.Name & My.Resources.Komma & Caller
             If e IsNot Nothing Then
                 ErrorString &= vbNewLine & e.ToString
             End If
@@ -483,6 +483,8 @@ Friend Class clsRegression
                 Case Else
                     Exit Sub
             End Select
+            ' A failed fit keeps its error status.
+            If String.Equals(Status, "Err", StringComparison.OrdinalIgnoreCase) Then Exit Sub
             Calc_Variance()
             With Get_Borders
                 .T_Wert = 0.0R
@@ -1500,7 +1502,7 @@ Friend Class clsRegression
         Try
             ClearAusreißer()
             ' The bounds count all rows of Werte, used or not.
-            If Werte.GetUpperBound(0) > 40 OrElse Werte.GetUpperBound(0) < 5 Then Exit Sub
+            If Werte.GetUpperBound(0) > 39 OrElse Werte.GetUpperBound(0) < 5 Then Exit Sub
             ' The x-direction residual below divides by B.
             If Get_Factors.B = 0 Then Exit Sub
             ' Ausreisser überprüfen
@@ -1549,7 +1551,7 @@ Friend Class clsRegression
     Private Sub Ausreißertest2()
         Try
             ClearAusreißer()
-            If Werte.GetUpperBound(0) > 40 OrElse Werte.GetUpperBound(0) < 5 Then Exit Sub
+            If Werte.GetUpperBound(0) > 39 OrElse Werte.GetUpperBound(0) < 5 Then Exit Sub
             ' Ausreisser überprüfen
             InitAusreißer()
             Dim n As Integer = Werte.GetUpperBound(0)
@@ -1587,7 +1589,7 @@ Friend Class clsRegression
     Private Sub Ausreißertest3()
         Try
             ClearAusreißer()
-            If Werte.GetUpperBound(0) > 40 OrElse Werte.GetUpperBound(0) < 5 Then Exit Sub
+            If Werte.GetUpperBound(0) > 39 OrElse Werte.GetUpperBound(0) < 5 Then Exit Sub
             ' Ausreisser überprüfen
             InitAusreißer()
             Dim n As Integer = Werte.GetUpperBound(0)
@@ -1623,7 +1625,7 @@ Friend Class clsRegression
     Private Sub Ausreißertest4()
         Try
             ClearAusreißer()
-            If Werte.GetUpperBound(0) > 40 OrElse Werte.GetUpperBound(0) < 5 Then Exit Sub
+            If Werte.GetUpperBound(0) > 39 OrElse Werte.GetUpperBound(0) < 5 Then Exit Sub
             ' Ausreisser überprüfen
             InitAusreißer()
             Dim n As Integer = Werte.GetUpperBound(0)
