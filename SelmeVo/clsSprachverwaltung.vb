@@ -49,7 +49,7 @@ Friend Class clsSprachverwaltung
             End If
             ' The two key columns come first, so a language column gives 0 or more and an unknown
             ' name gives -1 - 2 = -3. Example: a language in the third column gives 2 - 2 = 0.
-            SprachIndex = langTbl.Columns.IndexOf(value) - 2
+            SprachIndex = If(langTbl Is Nothing, -3, langTbl.Columns.IndexOf(value) - 2)
             If SprachIndex > -1 Then
                 lng = value
             Else
