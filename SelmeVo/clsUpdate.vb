@@ -155,7 +155,9 @@ Friend Class clsUpdate
             MyParent.ToolStripProgressBar1.Value = 0
             MyParent.ToolStripProgressBar1.Visible = True
             Me.ULog.Append(" - download size = " & wResponse.ContentLength.ToString(Me.CI) & " byte" & vbCrLf)
-            MyParent.ToolStripProgressBar1.Maximum = CInt(wResponse.ContentLength)
+            If wResponse.ContentLength > 0 Then
+                MyParent.ToolStripProgressBar1.Maximum = CInt(wResponse.ContentLength)
+            End If
 
             Using fs As New FileStream(lokalDestination, FileMode.Create)
                 Dim br As New BinaryReader(wResponse.GetResponseStream())
@@ -163,7 +165,7 @@ Friend Class clsUpdate
                 Do
                     BytesRead = br.Read(Buffer, 0, 1024)
                     bw.Write(Buffer, 0, BytesRead)
-                    MyParent.ToolStripProgressBar1.Value += BytesRead
+                    MyParent.ToolStripProgressBar1.Value = Math.Min(MyParent.ToolStripProgressBar1.Maximum, MyParent.ToolStripProgressBar1.Value + BytesRead)
                 Loop While BytesRead <> 0
             End Using
             wResponse.Close()
@@ -185,6 +187,9 @@ Friend Class clsUpdate
             Me.WriteError("Sub GetHTTPZip", e)
             Me.ULog.Append(" - error during download!!!" & vbCrLf)
         Finally
+            If wResponse IsNot Nothing Then
+                wResponse.Close()
+            End If
             Erase Buffer
             Buffer = Nothing
             lokalDestination = String.Empty
@@ -287,6 +292,7 @@ Friend Class clsUpdate
             If e.GetBaseException() IsNot Nothing Then
                 Me.ULog.Append(e.GetBaseException().ToString() & vbCrLf)
             End If
+            Throw
         End Try
         Me.ULog.Append(" - end Sub ShellCopy" & vbCrLf)
     End Sub
@@ -357,6 +363,7 @@ Friend Class clsUpdate
                         Me.ULog.Append(" - copy file" & fi.Name & " successful" & vbCrLf)
                     Catch eC As Exception
                         Me.ULog.Append(" - error in Sub CoypALL, fi.CopyTo = " & fi.Name & vbCrLf)
+                        Throw
                     End Try
                 End If
             Next
@@ -379,6 +386,7 @@ Friend Class clsUpdate
             If e.GetBaseException() IsNot Nothing Then
                 Me.ULog.Append(e.GetBaseException().ToString() & vbCrLf)
             End If
+            Throw
         End Try
         Me.ULog.Append(" - end Sub CopyAll" & vbCrLf)
     End Sub
