@@ -35,7 +35,7 @@ Partial Friend Class cmdNeu
                 lstUnit.Visible = True
                 lstUnit.SelectedIndex = 0
                 txtInitial.Visible = True
-                lblInitial.Visible = False
+                lblInitial.Visible = True
             End If
 
             If lstVerfahren.Text.IndexOf("RLU", StringComparison.CurrentCulture) > -1 Then
