@@ -142,8 +142,8 @@ Partial Friend Class cmdNeu
                     End If
 
                 End If
-                ' With no end found, the search window shrinks by one line per pass.
-                If Found = False Then LetzteZeile -= 1
+                ' With no complete series found, the search window shrinks by one line per pass.
+                If Found = False OrElse FirstRow = -99 Then LetzteZeile -= 1
             Loop Until LetzteZeile < 3
 
             Select Case testdt.Rows.Count
@@ -479,7 +479,7 @@ Partial Friend Class cmdNeu
                 Case 3
                     If chkMin5.Checked AndAlso chkMin15.Checked Then Feld = My.Resources.RLU_15
                     If chkMin5.Checked AndAlso chkMin30.Checked AndAlso Not chkMin15.Checked Then Feld = My.Resources.RLU_30
-                    If chkMin15.Checked AndAlso chkMin30.Checked Then Feld = My.Resources.RLU_30
+                    If chkMin15.Checked AndAlso chkMin30.Checked AndAlso Not chkMin5.Checked Then Feld = My.Resources.RLU_30
 
                 Case 4
                     Feld = My.Resources.RLU_30
