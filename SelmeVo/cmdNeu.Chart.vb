@@ -69,7 +69,7 @@ Partial Class cmdNeu
                 .DrawString("10", Font9, Pinsel, Xstr(65, 1), Ystr(-0.5, 1))
                 .DrawString("1", Font9, Pinsel, Xstr(31, 1), Ystr(-0.5, 1))
                 .DrawString("0.1", Font9, Pinsel, Xstr(0, 1), Ystr(-0.5, 1))
-                .DrawString(MyParent._lang.GetLangVal(My.Resources.frmLumi, "Konzentration"), Font9, Pinsel, Xstr(15, 2), Ystr(-15, 2))
+                .DrawString(MyParent._lang.GetLangVal(My.Resources.frmLumi, "Konzentration"), Font9, Pinsel, Xstr(30, 1), Ystr(-1.5, 1))
             End With
         Catch ex As Exception
             WriteError("Sub Draw_Scale_1", ex)
@@ -264,17 +264,25 @@ Partial Class cmdNeu
                 ' Every Draw_ method writes through btgr_1/btgr_2, so this must run for a box
                 ' before anything is drawn on it. A zero-sized PictureBox makes the Bitmap
                 ' constructor throw, and the old image stays.
+                Dim oldImg As Image = bmp_1
+                Dim oldGr As Graphics = btgr_1
                 bmp_1 = New Bitmap(Picture1.Width, Picture1.Height)
                 btgr_1 = Graphics.FromImage(bmp_1)
                 Call btgr_1.Clear(Color.White)
                 ' The PictureBox shows this bitmap object itself, so later drawing goes into the
                 ' displayed image.
                 Picture1.Image = bmp_1
+                If oldGr IsNot Nothing Then oldGr.Dispose()
+                If oldImg IsNot Nothing Then oldImg.Dispose()
             Else
+                Dim oldImg As Image = bmp_2
+                Dim oldGr As Graphics = btgr_2
                 bmp_2 = New Bitmap(Picture2.Width, Picture2.Height)
                 btgr_2 = Graphics.FromImage(bmp_2)
                 Call btgr_2.Clear(Color.White)
                 Picture2.Image = bmp_2
+                If oldGr IsNot Nothing Then oldGr.Dispose()
+                If oldImg IsNot Nothing Then oldImg.Dispose()
             End If
         Catch ex As Exception
             WriteError("Sub ClearImage", ex)
