@@ -219,12 +219,14 @@ Friend Class frmAdressverwaltung
             ' ends here without a message.
             If IO.File.Exists(Filename) = False Then Exit Sub
             ' Image.FromFile keeps the file open for as long as the image lives.
+            Dim OldImage As Image = FullImage
             FullImage = Image.FromFile(Filename)
             ' This sizes the white no-logo placeholder to the new logo, so switching the logo off
             ' keeps its proportions in the preview. It runs before _Customer.Image is replaced, so
             ' the pixel label shows the new size only after the DrawImage call below.
             Call InitialzeEmptyImage(False)
             MyParent._Customer.Image = FullImage
+            If OldImage IsNot Nothing Then OldImage.Dispose()
             ' Logos at least as wide as the preview bitmap switch to page mode; narrower ones are
             ' centred. Both start at 100 %.
             If FullImage.Width >= Pic.Image.Width Then
@@ -257,6 +259,7 @@ Friend Class frmAdressverwaltung
         cmdOpenImage.Enabled = True
         IsNewAddress = True
         IsChangedAddress = False
+        IsSaved = False
         chkCenter.Checked = True
         cmdSaveAddress.Enabled = True
         lstZ1L.Focus()
@@ -288,8 +291,9 @@ Friend Class frmAdressverwaltung
                 txtImage.Enabled = False
                 cmdOpenImage.Enabled = False
                 cmdBearbeiten.Enabled = True
-                ' After a successful save, FormClosing asks nothing.
+                ' After a successful save, FormClosing asks nothing until the next change.
                 IsSaved = True
+                HasChanged2 = False
             Else
                 System.Media.SystemSounds.Hand.Play()
             End If
@@ -407,6 +411,7 @@ Friend Class frmAdressverwaltung
     Private Sub cmdBearbeiten_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdBearbeiten.Click
         IsNewAddress = False
         IsChangedAddress = True
+        IsSaved = False
         txtZ1R.Enabled = True
         txtZ2.Enabled = True
         txtZ3.Enabled = True
@@ -460,6 +465,12 @@ Friend Class frmAdressverwaltung
             txtZ2.Text = dr(3).ToString
             txtZ3.Text = dr(4).ToString
             txtImage.Text = dr(5).ToString
+            lstLanguage.Text = dr(6).ToString
+            Select Case CInt(dr(7))
+                Case 0 : chkLeft.Checked = True
+                Case 1 : chkCenter.Checked = True
+                Case 2 : chkRight.Checked = True
+            End Select
             txtZ1R.Enabled = False
             txtZ2.Enabled = False
             txtZ3.Enabled = False
@@ -477,6 +488,7 @@ Friend Class frmAdressverwaltung
             ' Column 9 must lie between 10 and 150, or the assignment throws and the rest of this
             ' handler is skipped.
             TrackBar1.Value = CInt(dr(9))
+            Dim OldImage As Image = FullImage
             If IO.File.Exists(txtImage.Text.Trim) Then
                 FullImage = Image.FromFile(txtImage.Text.Trim)
                 MyParent._Customer.Image = FullImage
@@ -485,6 +497,7 @@ Friend Class frmAdressverwaltung
                 FullImage = My.Resources._letter_head
                 MyParent._Customer.Image = FullImage
             End If
+            If OldImage IsNot Nothing Then OldImage.Dispose()
             Call DrawImage()
             If lstZ1L.SelectedIndex > 0 Then
                 cmdBearbeiten.Enabled = True
@@ -650,6 +663,7 @@ Friend Class frmAdressverwaltung
 #Region "Methods"
     Private Sub DrawString()
         Try
+            If btgr IsNot Nothing Then btgr.Dispose()
             btgr = Graphics.FromImage(Pic.Image)
             Dim x As Single = 0
             Dim y As Single = 0
@@ -740,10 +754,13 @@ Friend Class frmAdressverwaltung
     Private Sub ClearImage()
         Try
             ' A new white bitmap the size of the Pic control replaces Pic.Image on every redraw.
+            Dim OldPreview As Image = Pic.Image
+            If btgr IsNot Nothing Then btgr.Dispose()
             bmp = New Bitmap(Pic.Width, Pic.Height)
             btgr = Graphics.FromImage(bmp)
             btgr.Clear(Color.White)
             Pic.Image = bmp
+            If OldPreview IsNot Nothing Then OldPreview.Dispose()
             If chkNoLogo.Checked Then
                 lblPixel.Text = String.Empty
             Else
@@ -880,7 +897,7 @@ Friend Class frmAdressverwaltung
             If Me.IsDisposed = False Then
                 ' The question appears only for unsaved edits made after the form was shown;
                 ' answering No cancels the close.
-                If (IsChangedAddress OrElse IsNewAddress OrElse HasChanged2) AndAlso IsSaved = False Then
+                If HasChanged2 OrElse ((IsChangedAddress OrElse IsNewAddress) AndAlso IsSaved = False) Then
                     Dim gr As Integer = MyParent.My_Warn_Question_YesNo(MyParent._lang.GetLangVal(My.Resources.frmAdressverwaltung, "Geändert"))
                     If gr = MsgBoxResult.No Then e.Cancel = True
                 End If

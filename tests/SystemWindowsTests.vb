@@ -36,8 +36,13 @@ Public Class SystemWindowsTests
         Pump()
         Assert.Equal(Logo, w.txtImage.Text)
         w.cmdSaveAddress.PerformClick()
+        ' Edited again after the save, closing asks whether to drop the edit; Yes drops it.
+        w.cmdBearbeiten.PerformClick()
+        w.txtZ2.Text = "Telefon 0123 457"
+        Answers.Enqueue(DialogResult.Yes)
         w.cmdClose.PerformClick()
         Pump()
+        Assert.Contains(Dialogs, Function(d) d.Contains(Haupt._lang.GetLangVal(SelmeVo.My.Resources.frmAdressverwaltung, "Geändert")))
         Assert.True(w.IsDisposed)
         Assert.Equal("Labor Süd", Haupt._Customer.Z1L)
         Haupt.Close()
