@@ -120,12 +120,13 @@ Friend Class frmAnzeige
         Try
 
             If Not Me.txtAnzeige.Text = String.Empty AndAlso Not Inhalt = String.Empty Then
+                Dim CopyText As String = Me.Inhalt
                 If MyParent.Use_GUID = True Then
                     Dim GetGUID As String = String.Empty
                     GetGUID = MyParent.WriteGUID("ViewWindowToClipboard", String.Empty)
-                    Me.Inhalt &= vbCrLf & "Document ID : " & GetGUID
+                    CopyText &= vbCrLf & "Document ID : " & GetGUID
                 End If
-                Clipboard.SetText(Me.Inhalt)
+                Clipboard.SetText(CopyText)
             End If
         Catch ex As Exception
             WriteError("Sub cmdCopy_Click", ex)
@@ -167,7 +168,7 @@ Friend Class frmAnzeige
                     End If
                     Dim Extension As String = FileName.Substring(FileName.Length - 4)
                     Extension = LCase(Extension)
-                    If Extension.IndexOf(".txt") = -1 Then Extension &= ".txt"
+                    If Extension.IndexOf(".txt") = -1 Then FileName &= ".txt"
 
                     If File.Exists(FileName) Then
                         Beep()

@@ -164,6 +164,11 @@ Public Class SystemWindowsTests
         a.cmdSaveReport.PerformClick()
         Pump()
         Assert.Contains(Dialogs, Function(d) d.Contains("The file already exists."))
+        ' A name typed without an extension gets ".txt".
+        Files.Enqueue(Path.Combine(Path.GetDirectoryName(Daten), "rechte2"))
+        a.cmdSaveReport.PerformClick()
+        Pump()
+        Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(Daten), "rechte2.txt")))
         a.cmdCopy.PerformClick()
         Dim Kopie As String = Clipboard.GetText()
         Assert.StartsWith(Bericht, Kopie)
