@@ -201,8 +201,9 @@ Partial Friend Class frmDataexport
 
     Friend Sub Protocol_Preview()
         Try
+            Dim oldImage As Image = MyBackgroundImage
             MyBackgroundImage = New Bitmap(522, 230)
-            Dim bgg As Graphics = Graphics.FromImage(MyBackgroundImage)
+            Using bgg As Graphics = Graphics.FromImage(MyBackgroundImage)
 
             Using DrawFont1 As Font = New Font(My.Resources.Arial, 8, FontStyle.Bold)
                 Using DrawFont1ItalicBold As Font = New Font(My.Resources.Arial, 8, FontStyle.Bold Or FontStyle.Italic)
@@ -253,8 +254,9 @@ Partial Friend Class frmDataexport
                                 ' until _Customer.Image is set again.
                                 If Not .Use_Logo Then
                                     Using B As New Bitmap(.Image.Width, .Image.Height)
-                                        Dim g = Graphics.FromImage(B)
-                                        g.Clear(Color.White)
+                                        Using g = Graphics.FromImage(B)
+                                            g.Clear(Color.White)
+                                        End Using
                                         .Image = DirectCast(B.Clone, Image)
                                     End Using
                                 End If
@@ -367,6 +369,8 @@ Partial Friend Class frmDataexport
                     End Using
                 End Using
             End Using
+            End Using
+            If oldImage IsNot Nothing Then oldImage.Dispose()
 
         Catch ex As Exception
             WriteError("Sub Protocol_Preview", ex)
@@ -497,10 +501,10 @@ Partial Friend Class frmDataexport
             For _Counter = 0 To ds_Adresse.Tables(0).Rows.Count - 1
                 _dtRow = ds_Adresse.Tables(0).Rows(_Counter)
                 ' If no row is marked Selected, the loop ends with _Counter equal to Rows.Count
-                ' and _dtRow on the last row. With one or more rows, that last row is then handled
-                ' by the _Counter > 0 branch below.
+                ' and _dtRow on the last row. _Counter is then set back to that row's index.
                 If CBool(_dtRow.Item(8)) Then Exit For
             Next
+            If _Counter = ds_Adresse.Tables(0).Rows.Count Then _Counter -= 1
 
             Dim _ImagePath As String = _dtRow.Item(5).ToString.Trim
 
