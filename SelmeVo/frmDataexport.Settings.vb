@@ -250,7 +250,7 @@ Partial Friend Class frmDataexport
                             UseAuthentication = True
                         End If 'Kompatibilität shter
 
-                        GraphicSavePfad = System.Windows.Forms.Application.StartupPath & "\"
+                        If GraphicSavePfad = String.Empty Then GraphicSavePfad = System.Windows.Forms.Application.StartupPath & "\"
                         ' Is_Save is required and drives both the status label and the security
                         ' mode used the next time a damaged file is found.
                         Is_Save = CBool(dr.Item("Software_Security"))
@@ -279,8 +279,8 @@ Partial Friend Class frmDataexport
 
                         BenutzterPortName = dr.Item("Used_Port_Name").ToString()
 
-                        ' An empty original folder falls back to the default. The other paths may
-                        ' stay empty.
+                        ' An empty original or graphics folder falls back to a default. The other
+                        ' paths may stay empty.
                         If OriginalOpenPfad = String.Empty Then OriginalOpenPfad = System.Windows.Forms.Application.StartupPath & "\originals"
 
                         dr = Nothing
