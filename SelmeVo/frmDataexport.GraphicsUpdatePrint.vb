@@ -54,6 +54,7 @@ Partial Friend Class frmDataexport
         Dim bmp As Bitmap = GetFormImage()
         If bmp Is Nothing Then Exit Sub
         Clipboard.SetImage(bmp)
+        bmp.Dispose()
     End Sub
 
     ''' <summary>
@@ -66,6 +67,7 @@ Partial Friend Class frmDataexport
         Dim bmp As Bitmap = GetFormImage()
         If bmp Is Nothing Then Exit Sub
         SaveBitmap(bmp)
+        bmp.Dispose()
     End Sub
 
     ''' <summary>
@@ -144,7 +146,7 @@ Partial Friend Class frmDataexport
                 Exit Sub
             End If
 
-            Dim Ext As String = FileName.Substring(FileName.Length - 3)
+            Dim Ext As String = LCase$(FileName.Substring(FileName.Length - 3))
 
             Dim iFor As Imaging.ImageFormat = Imaging.ImageFormat.Png
             Select Case Ext
@@ -371,9 +373,16 @@ Partial Friend Class frmDataexport
             End If
         Catch ex As Exception
             WriteError("Sub Print_Protocol", ex)
+            Exit Sub
         End Try
         PrintDocument2.Print()
         _Writer.Save_Message = "   - protocol " & Name & " printed on " & PrinterName
+    End Sub
+
+    Private Sub PrintDocument2_BeginPrint(sender As Object, e As Drawing.Printing.PrintEventArgs) _
+        Handles PrintDocument2.BeginPrint
+        AktuelleZeile = 0
+        Seite = 0
     End Sub
 
     ''' <summary>
@@ -449,7 +458,7 @@ Partial Friend Class frmDataexport
                     Dim x As Double = 0
                     Dim y As Double = 0
 
-                    AnzahlSeiten = 1
+                    If Seite = 0 Then AnzahlSeiten = 1
                     Seite += 1
 
                     Using work As New Font(My.Resources.Arial, 16, FontStyle.Bold)
@@ -697,8 +706,9 @@ Partial Friend Class frmDataexport
             End Using
         Catch ex As Exception
             WriteError("Sub PrintDocument2_PrintPage", ex)
+        Finally
+            SetFormLanguage()
         End Try
-        SetFormLanguage()
     End Sub
 
 
