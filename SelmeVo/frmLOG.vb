@@ -119,7 +119,7 @@ Friend Class frmLOG
             Dim start As Integer = txtLOG.SelectionStart
             ' Moving one past the current selection makes a repeated search find the next hit
             ' instead of the same one.
-            If start > 0 Then start += 1
+            If txtLOG.SelectionLength > 0 Then start += 1
 
             If start < 0 Then start = 0
 
@@ -133,9 +133,9 @@ Friend Class frmLOG
             If s > -1 Then
                 txtLOG.Focus()
                 txtLOG.SelectionStart = s
-                txtLOG.SelectionLength = txtSuche.Text.Length
+                txtLOG.SelectionLength = txtSuche.Text.Trim.Length
                 txtLOG.ScrollToCaret()
-                txtLOG.Select(s, txtSuche.Text.Length)
+                txtLOG.Select(s, txtSuche.Text.Trim.Length)
             End If
 
         Catch ex As Exception
