@@ -12,7 +12,7 @@ Partial Friend Class frmStatistik
 
         Dim g As Image = Me.Picture1.Image
         Dim Rec As New Rectangle
-        Dim Einheit As String = Me.MyParent._lang.GetLangVal(My.Resources.frmStatistik, "ShortExt")
+        Dim Einheit As String = String.Empty
 
         Dim StartXY As Double()
         Dim TabelleGehtWeiter As Boolean = False
@@ -43,6 +43,7 @@ Partial Friend Class frmStatistik
             ' The protocol language is switched on before any GetLangVal call on this page, so
             ' the printed labels use it. The form language is restored after the Try block.
             MyParent.SetProtocolLanguage()
+            Einheit = Me.MyParent._lang.GetLangVal(My.Resources.frmStatistik, "ShortExt")
 
             Dim AnzahlSeiten As Integer = 2
             ' The value handed to PreparePrintA rises from 2 to 3 once there are more than 24
