@@ -41,7 +41,7 @@ Partial Friend Class frmStatistik
             End Using
             Call ClearVariables()
             'Daten löschen?
-            If Grid1.Rows.Count > 2 AndAlso Grid1.Rows(1).Cells(1).ToString = String.Empty Then
+            If Grid1.Rows.Count > 2 AndAlso Convert.ToString(Grid1.Rows(1).Cells(1).Value, CI).Trim <> String.Empty Then
                 Dim Res As Integer = MyParent.My_Question_YesNo(MyParent._lang.GetLangVal(My.Resources.frmStatistik, "Daten Loeschen"))
                 If Res = MsgBoxResult.No Then Exit Sub
             End If

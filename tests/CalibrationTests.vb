@@ -144,6 +144,12 @@ Public Class CalibrationTests
             Dim Inhalt As String = File.ReadAllText(Datei & ".xml", Text.Encoding.GetEncoding(1252))
             Assert.DoesNotContain("DIN", Inhalt)
             Assert.DoesNotContain("_VALUES", Inhalt)
+            ' Loading over measured values asks first; No keeps them.
+            Answers.Enqueue(DialogResult.No)
+            Files.Enqueue(Datei & ".xml")
+            w.cmdLoadFromFile.PerformClick()
+            Assert.Contains(Dialogs, Function(d) d.Contains(Haupt._lang.GetLangVal("frmStatistik", "Daten Loeschen")))
+            Assert.Equal(Gemessen, Spalte(w, 1))
             w.Close()
             Pump()
 
