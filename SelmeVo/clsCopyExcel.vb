@@ -1370,7 +1370,7 @@ Friend Class clsCopyExcel
         If CBool(dgv.Rows(i).Cells(10).Value) Then
 
           If IstInverse = True Then
-            k = sta - i + sv
+            k = sta - i - sv
           Else
             k = i - sv
           End If
@@ -1526,8 +1526,8 @@ Friend Class clsCopyExcel
     Try
 
       ' GoBack holds, per sheet position, the last row written; it starts at 1 (the header row),
-      ' so the first data row lands in row 2. GoAddBack is subtracted from that row number. Both
-      ' arrays must grow whenever a sheet is added.
+      ' so the first data row lands in row 2. It counts valid rows only, so skipped rows leave no
+      ' gap. Both arrays must grow whenever a sheet is added.
       ReDim GoBack(0)
       ReDim GoAddBack(0)
       GoBack(0) = 1
@@ -1595,7 +1595,7 @@ Friend Class clsCopyExcel
 
           End If
 
-          Dim ax As String = "A" & (GoBack(SheetIndex - 1) - GoAddBack(SheetIndex - 1)).ToString(CI)
+          Dim ax As String = "A" & GoBack(SheetIndex - 1).ToString(CI)
 
           If dgv.Rows(i).Cells(0).Value Is DBNull.Value Then
 
@@ -1627,7 +1627,7 @@ Friend Class clsCopyExcel
 
                 End If
 
-                ax = (frmDataexport.GetCellString(k_new) & (GoBack(SheetIndex - 1) - GoAddBack(SheetIndex - 1)).ToString(CI)).Trim
+                ax = (frmDataexport.GetCellString(k_new) & GoBack(SheetIndex - 1).ToString(CI)).Trim
 
                 Call SetCell(ax, i, j)
 
