@@ -1517,7 +1517,6 @@ Friend Class clsCopyExcel
                                          ByVal ste As Integer) As Boolean
 
     Dim GoBack() As Integer
-    Dim GoAddBack() As Integer
     Dim SheetIndex As Integer
     Dim iname As New Dictionary(Of String, Integer)
 
@@ -1527,20 +1526,16 @@ Friend Class clsCopyExcel
 
       ' GoBack holds, per sheet position, the last row written; it starts at 1 (the header row),
       ' so the first data row lands in row 2. It counts valid rows only, so skipped rows leave no
-      ' gap. Both arrays must grow whenever a sheet is added.
+      ' gap. It must grow whenever a sheet is added.
       ReDim GoBack(0)
-      ReDim GoAddBack(0)
       GoBack(0) = 1
-      GoAddBack(0) = 0
 
       If wb.Sheets.Count > 1 Then
 
         ReDim GoBack(wb.Sheets.Count - 1)
-        ReDim GoAddBack(wb.Sheets.Count - 1)
 
         For isq As Integer = 0 To wb.Sheets.Count - 1
           GoBack(isq) = 1
-          GoAddBack(isq) = 0
         Next
 
       End If
@@ -1571,8 +1566,6 @@ Friend Class clsCopyExcel
 
             ReDim Preserve GoBack(wb.Sheets.Count - 1)
             GoBack(wb.Sheets.Count - 1) = 1
-            ReDim Preserve GoAddBack(wb.Sheets.Count - 1)
-            GoAddBack(wb.Sheets.Count - 1) = 0
 
             SheetIndex = HasWorkbookTabName(NewSheetName)
 
@@ -1667,12 +1660,6 @@ Friend Class clsCopyExcel
             Call WriteError("Sub SaveEXCEL, part eee", ex)
           End Try
 
-        Else 'CBool(dgv.Rows(i).Cells(10).Value) Then
-
-          If SheetIndex > 1 Then
-            GoAddBack(SheetIndex - 1) += 1
-          End If 'SheetIndex > 1 Then
-
         End If 'CBool(dgv.Rows(i).Cells(10).Value) Then
 
         If IstInverse = True Then
@@ -1711,10 +1698,8 @@ Friend Class clsCopyExcel
 
     Finally
 
-      GoAddBack = Nothing
       GoBack = Nothing
 
-      GoAddBack = Nothing
       GoBack = Nothing
       k_new = Nothing
 
