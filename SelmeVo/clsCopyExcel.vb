@@ -1524,18 +1524,19 @@ Friend Class clsCopyExcel
 
     Try
 
-      ' GoBack holds, per sheet position, the last row written; it starts at 1 (the header row),
-      ' so the first data row lands in row 2. It counts valid rows only, so skipped rows leave no
-      ' gap. It must grow whenever a sheet is added.
+      ' GoBack holds, per sheet name in the order of first use, the last row written; it starts at
+      ' -1, so the first row of a name looks up the sheet's first empty row (row 2 below a new
+      ' header, or below the rows already there). It counts valid rows only, so skipped rows leave
+      ' no gap. It must grow whenever a sheet is added.
       ReDim GoBack(0)
-      GoBack(0) = 1
+      GoBack(0) = -1
 
       If wb.Sheets.Count > 1 Then
 
         ReDim GoBack(wb.Sheets.Count - 1)
 
         For isq As Integer = 0 To wb.Sheets.Count - 1
-          GoBack(isq) = 1
+          GoBack(isq) = -1
         Next
 
       End If
@@ -1565,7 +1566,7 @@ Friend Class clsCopyExcel
             sh.Name = NewSheetName
 
             ReDim Preserve GoBack(wb.Sheets.Count - 1)
-            GoBack(wb.Sheets.Count - 1) = 1
+            GoBack(wb.Sheets.Count - 1) = -1
 
             SheetIndex = HasWorkbookTabName(NewSheetName)
 
@@ -1574,12 +1575,12 @@ Friend Class clsCopyExcel
           ' iname fixes each sheet name's index at its first use, so later rows for the same name
           ' keep writing to the same counters.
           If Not iname.ContainsKey(NewSheetName) Then
-            iname.Add(NewSheetName, wb.Sheets.Count)
+            iname.Add(NewSheetName, iname.Count + 1)
           End If
 
           SheetIndex = iname(NewSheetName)
 
-          ' For example, a fresh sheet at GoBack = 1 gets its first row in A2 and its next in A3.
+          ' For example, a fresh sheet gets its first row in A2 (the lookup) and its next in A3.
           GoBack(SheetIndex - 1) += 1
 
           If GoBack(SheetIndex - 1) = 0 Then

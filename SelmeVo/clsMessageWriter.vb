@@ -170,7 +170,7 @@ Friend Class clsMessageWriter
         Catch ex As Exception
             Dim ErrorMessage As String = "clsMessageWriter, Function SaveText, Path = " & Path & ", Mode = " & Mode.ToString & ", Codepage = " & E.WebName & vbNewLine
             ErrorMessage &= ex.ToString
-            If Not SaveError(ErrorMessage) Then MyParent.My_Error(ErrorMessage)
+            If Path = Error_Log_Path OrElse Not SaveError(ErrorMessage) Then MyParent.My_Error(ErrorMessage)
         End Try
         Return False
     End Function
@@ -378,7 +378,7 @@ Friend Class clsMessageWriter
             If SB.ToString.IndexOf(eString, StringComparison.Ordinal) > -1 Then
                 Dim Eingang As String = SB.ToString
                 Dim ei As String = Me.FindEncoding(Eingang)
-                If ei.Length > 0 Then TopNew.Append(Eingang.Replace(ei, E.WebName))
+                If ei.Length > 0 Then TopNew.Append(Eingang.Replace(ei, E.WebName)) Else TopNew.Append(Eingang.Replace(eString & """1.0""", eString & """1.0"" encoding=""" & E.WebName & """"))
             Else
                 TopNew.Append(eString & """1.0"" encoding=""" & E.WebName & """ standalone=""yes""?>" & vbNewLine)
                 TopNew.Append(SB.ToString)

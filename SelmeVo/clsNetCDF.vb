@@ -191,9 +191,11 @@ Friend Class clsNetCDF
     Friend Function CDF_GetAttText(VID As Integer, AttName As String) As String
         Dim helptext As New StringBuilder(1024)
         Try
-            Const max As Integer = 1024
-            ' Attribute text is read into a fixed 1024-byte buffer. A new array is all zeros, so
-            ' shorter text keeps a zero byte after it.
+            Dim max As Integer = 1024
+            ' Attribute text is read into a buffer of 1024 bytes, or of its length plus one when it
+            ' is longer. A new array is all zeros, so the text keeps a zero byte after it.
+            Dim attlen As IntPtr
+            If NativeMethods.nc_Inq_AttLen(CDF_ID, VID, AttName, attlen) = 0 Then max = Math.Max(max, attlen.ToInt32 + 1)
             Dim ausgabe As Byte() = New Byte(max - 1) {}
             ausgabe.Initialize()
             error_status = NativeMethods.nc_Get_Att_Text(CDF_ID, VID, AttName, ausgabe(0))

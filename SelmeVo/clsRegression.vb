@@ -934,6 +934,9 @@ Friend Class clsRegression
                 Abweichungen.Sy1 = Sqrt(Sxy2 / (ZTeiler - 2))
                 Abweichungen.SF0a = Abweichungen.Sy1 * Sqrt((1 / ZTeiler) + (Get_Sigmas.Xquer ^ 2 / Get_Sigmas.QX2))
                 Abweichungen.SF1a = Abweichungen.Sy1 / Sqrt(Get_Sigmas.QX2)
+                ' Through the origin the slope B = Σxy/Σx² has the deviation Sy1/√Σx²; the
+                ' intercept is fixed at zero, so SF0b stays zero.
+                Abweichungen.SF1b = Abweichungen.Sy1 / Sqrt(Get_Summs.XX2)
                 ' 1 - SSresidual/SStotal. Each degree writes its own slot, Grad - 1.
                 ' ClearVariables never clears Korrelation, so slots of other degrees keep earlier
                 ' results.

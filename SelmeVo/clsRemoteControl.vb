@@ -1618,7 +1618,7 @@ Class clsRemoteControl
                                 If Not dicFriendlyNamesPort.ContainsKey(PortName) Then dicFriendlyNamesPort.Add(PortName, FriendlyName)
                             End If
                             FriendlyNames(z)(1) = PortName
-                        Else
+                        ElseIf FriendlyNames(z)(1) Is Nothing Then
                             FriendlyNames(z)(1) = "---"
                         End If
                     Next

@@ -607,7 +607,8 @@ Partial Friend Class clsSendToLIMS : Implements IMN_Class
             Do
                 Dim Inhalt As String = String.Empty
                 ' Receive blocks this background thread; closing the socket or aborting the thread
-                ' in CleanUp is what ends it. Only the last chunk received is kept.
+                ' in CleanUp ends it, and so does the LIS closing the connection (0 bytes). Only
+                ' the last chunk received is kept.
                 Bytes = Server.Receive(ReceiveBuffer)
 
                 If Bytes > 0 Then
@@ -615,7 +616,7 @@ Partial Friend Class clsSendToLIMS : Implements IMN_Class
                     If Inhalt <> String.Empty Then LastReceived = Inhalt
                 End If
 
-            Loop While Not Ende
+            Loop While Not Ende AndAlso Bytes > 0
 
         Catch ex As Exception
             WriteError("Sub SendToHTTP", ex)

@@ -262,15 +262,25 @@ Partial Friend Class cmdNeu
 
     Private Sub txtInitial_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtInitial.KeyUp
 
-        ' Only a positive value on Enter converts the grid to concentrations.
+        ' Only a positive value on Enter scales the concentrations from the initial value they
+        ' were converted with to the new one; Enter again leaves them alone.
         If e.KeyCode = Keys.Enter Then
             txtInitial.Text = txtInitial.Text.Replace(",", ".").Trim
             Dim Initial As Double = Val(txtInitial.Text)
-            If Initial > 0 Then
-                CalcConc()
+            If Initial > 0 AndAlso OldInitial > 0 Then
+                For Each r As DataGridViewRow In Grid1.Rows
+                    If r.Cells(My.Resources.Dilution).Value IsNot DBNull.Value Then r.Cells(My.Resources.Dilution).Value = CDbl(r.Cells(My.Resources.Dilution).Value) * Initial / OldInitial
+                Next
+                OldInitial = Initial
+                Grid1.Refresh()
             End If
         End If
 
+    End Sub
+
+    ''' <summary>The initial value the concentrations in the grid were converted with, before the user changes it.</summary>
+    Private Sub txtInitial_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtInitial.Enter
+        OldInitial = Val(txtInitial.Text.Replace(",", ".").Trim)
     End Sub
 
     Private Sub txtInitial_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtInitial.TextChanged

@@ -212,6 +212,7 @@ Partial Friend Class cmdNeu
     Private Pinsel As New System.Drawing.SolidBrush(Color.Black)
     Private Ersteller As New Erstellt
     Private OldListIndex As Integer = -99
+    Private OldInitial As Double = 0
     Private LRUCounter As Integer = 0
     Private DoPrint As Boolean = False
 

@@ -166,15 +166,13 @@ Partial Class cmdNeu
         Dim Rg As Double
 
         Dim Gamma_Tag As String = String.Empty
-        ' When several boxes are checked the last test wins, so 30 Min. takes precedence here,
-        ' while SetStatistik gives 5 Min. precedence.
+        ' The same time as SetStatistik fitted: the first checked in the order 5, 15, 30 Min., and
+        ' 30 Min. with none checked.
         If chkMin5.Checked Then
             Gamma_Tag = My.Resources.Gamma_5
-        End If
-        If chkMin15.Checked Then
+        ElseIf chkMin15.Checked Then
             Gamma_Tag = My.Resources.Gamma_15
-        End If
-        If chkMin30.Checked Then
+        Else
             Gamma_Tag = My.Resources.Gamma_30
         End If
 

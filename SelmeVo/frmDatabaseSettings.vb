@@ -248,13 +248,13 @@ Partial Friend Class frmDatabaseSettings
 
             'SQL Server
             If text <> String.Empty Then
-                connections = text.Split(ControlChars.CrLf)
+                connections = text.Split(New String() {ControlChars.CrLf}, StringSplitOptions.RemoveEmptyEntries)
                 If Not connections Is Nothing Then
                     ReDim Me.SQLServerStrings(connections.GetUpperBound(0))
                     ReDim Me.SQLServerTitle(connections.GetUpperBound(0))
                     For i As Integer = 0 To connections.GetUpperBound(0)
-                        ' Each line is "title~connection string". A line without "~" throws here,
-                        ' and the Catch skips the remaining files.
+                        ' Each line is "title~connection string"; empty lines are left out. A line
+                        ' without "~" throws here, and the Catch skips the remaining files.
                         Dim part() As String = connections(i).Split("~")
                         Me.SQLServerTitle(i) = part(0)
                         Me.SQLServerStrings(i) = part(1)
@@ -267,7 +267,7 @@ Partial Friend Class frmDatabaseSettings
             text = Me.MyParent._Writer.ReadText(path, FileMode.Open, enc)
             connections = Nothing
             If text <> String.Empty Then
-                connections = text.Split(ControlChars.CrLf)
+                connections = text.Split(New String() {ControlChars.CrLf}, StringSplitOptions.RemoveEmptyEntries)
                 If Not connections Is Nothing Then
                     ReDim Me.OracleStrings(connections.GetUpperBound(0))
                     ReDim Me.OracleTitle(connections.GetUpperBound(0))
@@ -284,7 +284,7 @@ Partial Friend Class frmDatabaseSettings
             text = Me.MyParent._Writer.ReadText(path, FileMode.Open, enc)
             connections = Nothing
             If text <> String.Empty Then
-                connections = text.Split(ControlChars.CrLf)
+                connections = text.Split(New String() {ControlChars.CrLf}, StringSplitOptions.RemoveEmptyEntries)
                 If Not connections Is Nothing Then
                     ReDim Me.OLEStrings(connections.GetUpperBound(0))
                     ReDim Me.OLETitle(connections.GetUpperBound(0))
@@ -301,7 +301,7 @@ Partial Friend Class frmDatabaseSettings
             text = Me.MyParent._Writer.ReadText(path, FileMode.Open, enc)
             connections = Nothing
             If text <> String.Empty Then
-                connections = text.Split(ControlChars.CrLf)
+                connections = text.Split(New String() {ControlChars.CrLf}, StringSplitOptions.RemoveEmptyEntries)
                 If Not connections Is Nothing Then
                     ReDim Me.ODBCString(connections.GetUpperBound(0))
                     ReDim Me.ODBCTitle(connections.GetUpperBound(0))

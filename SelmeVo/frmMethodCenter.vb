@@ -1865,7 +1865,7 @@ Partial Friend Class frmMethodCenter
             ds1.Tables("LeftTable").AcceptChanges()
             Using dv As New DataView(ds1.Tables("LeftTable"))
                 dv.RowFilter = "[DELETED] = False"
-                DataGrid1.DataSource = dv
+                DataGrid1.DataSource = dv1
                 MsgStr = "   --- all rows in quariria database deleted by user " & MyParent._MNUser.User_Name
                 MyParent._Writer.Save_Message = MsgStr
                 MyParent.My_Information(MsgStr)
@@ -2273,16 +2273,14 @@ Partial Friend Class frmMethodCenter
                 If MyParent.Present_Photometer = frmDataexport.enumPhotometer.PF12P Then
                     If Form > -1 AndAlso Form < 50 Then
                         RightPF12PMethod = New clsPF12PMethod
-                        MyParent._Com1.GetPF12PMethodByNumber(RightPF12PMethod, Form)
-                        res = True
+                        res = MyParent._Com1.GetPF12PMethodByNumber(RightPF12PMethod, Form)
                     Else
                         res = False
                     End If
                 Else
                     If Form > 1999 AndAlso Form < 3000 Then
                         RightPF3Method = New clsPF3Method
-                        MyParent._Com1.GetPF3MethodByNumber(RightPF3Method, Form)
-                        res = True
+                        res = MyParent._Com1.GetPF3MethodByNumber(RightPF3Method, Form)
                     Else
                         res = False
                     End If

@@ -114,6 +114,9 @@ Public Class CalibrationTests
             Assert.Equal(0.0, CType(Feld(w, "A"), Double())(0))
             Assert.Equal(0.0, Faktoren(w, 0)(0))
             Assert.Equal(1 / B, Faktoren(w, 0)(1), 12)
+            ' Its slope deviation: sqrt(sum((y - B x)^2) / (10 - 1)) / sqrt(sum(x^2)).
+            Dim Sy As Double = Math.Sqrt(X.Zip(Yw, Function(a, b2) (b2 - B * a) ^ 2).Sum() / 9)
+            Assert.Equal(Sy / Math.Sqrt(X.Sum(Function(a) a * a)), CType(Feld(w, "SF1"), Double())(0), 6)
         Finally
             Haupt.Close()
             Pump()

@@ -72,6 +72,10 @@ Public Class DatabaseTests
         Dim Daten As String = NewDataFolder()
         Dim Sätze As String = Path.Combine(Path.GetDirectoryName(Daten), "records.txt")
         Dim Geraet As Process = StartDevice("COM47", "python3", Path.Combine(RepoRoot, "stubs", "photometer", "sender.py"), "--records", Sätze)
+        ' A connection file that ends with a line break, as editors leave it, keeps the files after it read.
+        Dim SqlServer As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ini", "sqlserver_connections.ini")
+        Dim Vorher As String = File.ReadAllText(SqlServer)
+        File.AppendAllText(SqlServer, vbCrLf)
         Dim Haupt = StartMain()
         Try
             Haupt.Last_Com_Name = "COM47"
@@ -103,6 +107,7 @@ Public Class DatabaseTests
             Haupt.Close()
             Pump()
             StopDevice(Geraet)
+            File.WriteAllText(SqlServer, Vorher)
         End Try
         Assert.False(File.Exists(Path.Combine(Daten, "errorlog", "error.crp")))
     End Sub

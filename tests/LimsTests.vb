@@ -173,13 +173,21 @@ Public Class LimsTests
     Public Sub ARowSentOverTCPReachesTheLis()
         NewDataFolder()
         Dim Ausgabe As String = Path.GetTempFileName()
-        Dim Port As Integer = CInt(StartLis("""" & Ausgabe & """ --tcp 0").StandardOutput.ReadLine().Split(" "c)(1))
+        Dim LisProzess As Process = StartLis("""" & Ausgabe & """ --tcp 0")
+        Dim Port As Integer = CInt(LisProzess.StandardOutput.ReadLine().Split(" "c)(1))
         Dim Haupt = StartMain()
         PlainRecord(Haupt, 3)
         Haupt._LIMS.Server = "localhost"
         Haupt._LIMS.TCP_Port = Port
-        OnlineWithRow(Haupt).btnLIMS.PerformClick()
+        Dim Online = OnlineWithRow(Haupt)
+        Online.btnLIMS.PerformClick()
         Assert.Equal("1;Probe 7;12.35" & vbCrLf, WaitForFile(Ausgabe, 17))
+
+        ' The LIS closing the connection ends the thread that waits for its answers.
+        Dim Sender As Object = GetType(SelmeVo.frmOnline).GetField("LIMSSender", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Online)
+        Dim Empfang = CType(GetType(SelmeVo.clsSendToLIMS).GetField("ReceiveThread", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Sender), Threading.Thread)
+        LisProzess.Kill()
+        Assert.True(Empfang.Join(5000))
         Haupt.Close()
         Pump()
         File.Delete(Ausgabe)

@@ -89,6 +89,14 @@ Public Class LumiTests
             Assert.Equal(5.12, Ergebnis(L, "EC_20"), 3)
             ' In % of the initial value (the concentrations are rounded to 4 places, so not quite 18.777).
             Assert.Equal(18.776, Ergebnis(L, "EC_50_Pro"), 3)
+            ' A new initial value of 246 mg/l doubles the concentrations once, with Enter pressed twice.
+            GetType(Control).GetMethod("OnEnter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(L.txtInitial, New Object() {EventArgs.Empty})
+            L.txtInitial.Text = "246"
+            For Each Mal As Integer In {1, 2}
+                GetType(Control).GetMethod("OnKeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(L.txtInitial, New Object() {New KeyEventArgs(Keys.Enter)})
+            Next
+            L.cmdBerechnen.PerformClick()
+            Assert.Equal("EC(50) = 46.19 mg/l", L.lblErgebnis_2.Text)
         Finally
             Haupt.Close()
             Pump()
@@ -121,6 +129,17 @@ Public Class LumiTests
             Assert.Equal("LOG C = 1.226 x LOG G + 1.304", L.lblErgebnis_1.Text)
             Assert.Equal("EC(50) = 20.125 %", L.lblErgebnis_2.Text)
             Assert.Equal(3.676, Ergebnis(L, "EC_20"), 3)
+
+            ' With 5 and 30 Min. checked the fit is on the 5-minute readings (here those of 30 minutes),
+            ' and so is the outlier check: row S 5, far off at 30 minutes only, stays in.
+            For Each r As DataGridViewRow In L.Grid1.Rows
+                r.Cells(SelmeVo.My.Resources.RLU_5).Value = r.Cells(SelmeVo.My.Resources.RLU_30).Value
+            Next
+            L.Grid1.Rows(8).Cells(SelmeVo.My.Resources.RLU_30).Value = 100
+            L.chkMin5.Checked = True
+            L.cmdBerechnen.PerformClick()
+            Assert.Equal("True", Spalte(L, SelmeVo.My.Resources.Deleted)(8))
+            Assert.Equal("EC(50) = 20.125 %", L.lblErgebnis_2.Text)
             Assert.Equal(14, L.N2)
         Finally
             Haupt.Close()

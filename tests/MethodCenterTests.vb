@@ -206,6 +206,15 @@ Public Class MethodCenterTests
             Assert.Equal(1, w.DataGrid1.Rows.Count)
             w.cmRestoreDeleted.PerformClick()
             Assert.Equal(2, w.DataGrid1.Rows.Count)
+
+            ' The whole database deleted and restored: the list shows both again, in its four columns.
+            w.DataGrid1.ClearSelection()
+            Answers.Enqueue(DialogResult.Yes)
+            w.cmdDatenBankLöschen.PerformClick()
+            Assert.Equal(0, w.DataGrid1.Rows.Count)
+            w.cmRestoreDeleted.PerformClick()
+            Assert.Equal(2, w.DataGrid1.Rows.Count)
+            Assert.Equal(4, w.DataGrid1.Columns.Cast(Of DataGridViewColumn).Count(Function(c) c.Visible))
         Finally
             Haupt.Close()
             Pump()

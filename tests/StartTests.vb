@@ -48,6 +48,23 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub AnErrorTheErrorLogCannotTakeIsShownOnce()
+        Dim Daten As String = NewDataFolder()
+        Dim Haupt = StartMain()
+        Dim Log As String = Path.Combine(Daten, "errorlog", "error.log")
+        File.Delete(Log)
+        Directory.CreateDirectory(Log)
+        Try
+            Haupt._Writer.Save_Error("Testfehler")
+            Assert.Single(Dialogs, Function(d) d.Contains("Function SaveText"))
+        Finally
+            Directory.Delete(Log)
+            Haupt.Close()
+            Pump()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub WithoutTheLanguageFileTheProgramCloses()
         NewDataFolder()
         Dim Mitgeliefert As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "language")
