@@ -1863,20 +1863,17 @@ Partial Friend Class frmMethodCenter
                 ds1.Tables("LeftTable").Rows(i)("DELETED") = True
             Next i
             ds1.Tables("LeftTable").AcceptChanges()
-            Using dv As New DataView(ds1.Tables("LeftTable"))
-                dv.RowFilter = "[DELETED] = False"
-                DataGrid1.DataSource = dv1
-                MsgStr = "   --- all rows in quariria database deleted by user " & MyParent._MNUser.User_Name
-                MyParent._Writer.Save_Message = MsgStr
-                MyParent.My_Information(MsgStr)
-                If MyParent.Present_Photometer = frmDataexport.enumPhotometer.PF12P Then
-                    Call Save_PF12P_Database()
-                Else
-                    Call Save_PF3_Database()
-                End If
-                DataGrid1.Refresh()
-                DataGrid1.ClearSelection()
-            End Using
+            ' The grid stays on dv1, whose [DELETED] = False filter now hides every row.
+            MsgStr = "   --- all rows in quariria database deleted by user " & MyParent._MNUser.User_Name
+            MyParent._Writer.Save_Message = MsgStr
+            MyParent.My_Information(MsgStr)
+            If MyParent.Present_Photometer = frmDataexport.enumPhotometer.PF12P Then
+                Call Save_PF12P_Database()
+            Else
+                Call Save_PF3_Database()
+            End If
+            DataGrid1.Refresh()
+            DataGrid1.ClearSelection()
         Catch ex As Exception
             Call WriteError("Sub cmdDatenBankLöschen_Click", ex)
         End Try
